@@ -712,6 +712,44 @@ Module AnIsoHCom
     End Sub
 
     ''' <summary>
+    ''' 節点応力ファイルを読み込む: puts stress column kcol (1 σx … 10 σmises) of each material's
+    ''' block "＊＊ 節点応力の出力 ＊＊" into tfbuf(node, material), and sets VdispMin and VdispMax
+    ''' from the values read. A block lists only the nodes of its material and ends at the next
+    ''' separator line.
+    ''' </summary>
+    Public Sub CfileStressU(ByVal fxx As String, ByVal kcol As Integer, ByRef tfbuf(,) As Single)
+        Dim s As String
+        Dim i, m As Integer
+        Dim tb As Single
+
+        Dim fs As New System.IO.StreamReader(fxx)
+
+        i = 0
+        For m = 1 To Nmat
+            Do
+                s = fs.ReadLine()
+            Loop While s <> "＊＊ 節点応力の出力 ＊＊"
+            s = fs.ReadLine()
+            Do
+                Dim thisArray() As String = fs.ReadLine().Split(",")
+                If Len(thisArray(0)) > 10 Then Exit Do
+                tb = CSng(thisArray(kcol))
+                tfbuf(CInt(thisArray(0)), m) = tb
+                i = i + 1
+                If i = 1 Then
+                    VdispMin = tb : VdispMax = tb
+                ElseIf tb < VdispMin Then
+                    VdispMin = tb
+                ElseIf tb > VdispMax Then
+                    VdispMax = tb
+                End If
+            Loop
+        Next
+        fs.Close()
+
+    End Sub
+
+    ''' <summary>
     ''' Maps model axes to viewing axes: model Z becomes the vertical view axis, and model Y becomes
     ''' the depth, pushed back by rlenb. PerspecCalc divides by Zview, so rlenb has to keep every
     ''' Zview positive.

@@ -54,6 +54,18 @@ Partial Class HSt3Draw
     Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
     Friend WithEvents Label18 As System.Windows.Forms.Label
     Friend WithEvents Button7 As System.Windows.Forms.Button
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButton4 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton5 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton6 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton7 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton8 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton9 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton10 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton11 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton12 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton13 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton14 As System.Windows.Forms.RadioButton
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.PictureBox1 = New System.Windows.Forms.PictureBox()
@@ -99,9 +111,22 @@ Partial Class HSt3Draw
         Me.Label7 = New System.Windows.Forms.Label()
         Me.TextBox3 = New System.Windows.Forms.TextBox()
         Me.Label18 = New System.Windows.Forms.Label()
+        Me.GroupBox4 = New System.Windows.Forms.GroupBox()
+        Me.RadioButton4 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton5 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton6 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton7 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton8 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton9 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton10 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton11 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton12 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton13 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton14 = New System.Windows.Forms.RadioButton()
         CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.GroupBox3.SuspendLayout()
         Me.GroupBox2.SuspendLayout()
+        Me.GroupBox4.SuspendLayout()
         Me.SuspendLayout()
         'Label1
         Me.Label1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
@@ -313,6 +338,102 @@ Partial Class HSt3Draw
         Me.Label17.Size = New System.Drawing.Size(87, 12)
         Me.Label17.TabIndex = 0
         Me.Label17.Text = "等温線図の区分"
+        'GroupBox4: the stress choice, shown only in the stress mode (HSt3Pos1)
+        Me.GroupBox4.Controls.Add(Me.RadioButton4)
+        Me.GroupBox4.Controls.Add(Me.RadioButton5)
+        Me.GroupBox4.Controls.Add(Me.RadioButton6)
+        Me.GroupBox4.Controls.Add(Me.RadioButton7)
+        Me.GroupBox4.Controls.Add(Me.RadioButton8)
+        Me.GroupBox4.Controls.Add(Me.RadioButton9)
+        Me.GroupBox4.Controls.Add(Me.RadioButton10)
+        Me.GroupBox4.Controls.Add(Me.RadioButton11)
+        Me.GroupBox4.Controls.Add(Me.RadioButton12)
+        Me.GroupBox4.Controls.Add(Me.RadioButton13)
+        Me.GroupBox4.Controls.Add(Me.RadioButton14)
+        Me.GroupBox4.Location = New System.Drawing.Point(16, 436)
+        Me.GroupBox4.Name = "GroupBox4"
+        Me.GroupBox4.Size = New System.Drawing.Size(152, 168)
+        Me.GroupBox4.TabIndex = 40
+        Me.GroupBox4.TabStop = False
+        Me.GroupBox4.Text = "等高線図の応力"
+        Me.GroupBox4.Visible = False
+        'RadioButton4
+        Me.RadioButton4.AutoSize = True
+        Me.RadioButton4.Location = New System.Drawing.Point(12, 18)
+        Me.RadioButton4.Name = "RadioButton4"
+        Me.RadioButton4.TabIndex = 0
+        Me.RadioButton4.Text = "なし"
+        Me.RadioButton4.UseVisualStyleBackColor = True
+        'RadioButton5
+        Me.RadioButton5.AutoSize = True
+        Me.RadioButton5.Location = New System.Drawing.Point(12, 42)
+        Me.RadioButton5.Name = "RadioButton5"
+        Me.RadioButton5.TabIndex = 1
+        Me.RadioButton5.Text = "σx"
+        Me.RadioButton5.UseVisualStyleBackColor = True
+        'RadioButton6
+        Me.RadioButton6.AutoSize = True
+        Me.RadioButton6.Location = New System.Drawing.Point(12, 66)
+        Me.RadioButton6.Name = "RadioButton6"
+        Me.RadioButton6.TabIndex = 2
+        Me.RadioButton6.Text = "σy"
+        Me.RadioButton6.UseVisualStyleBackColor = True
+        'RadioButton7
+        Me.RadioButton7.AutoSize = True
+        Me.RadioButton7.Location = New System.Drawing.Point(12, 90)
+        Me.RadioButton7.Name = "RadioButton7"
+        Me.RadioButton7.TabIndex = 3
+        Me.RadioButton7.Text = "σz"
+        Me.RadioButton7.UseVisualStyleBackColor = True
+        'RadioButton8
+        Me.RadioButton8.AutoSize = True
+        Me.RadioButton8.Location = New System.Drawing.Point(12, 114)
+        Me.RadioButton8.Name = "RadioButton8"
+        Me.RadioButton8.TabIndex = 4
+        Me.RadioButton8.Text = "τxy"
+        Me.RadioButton8.UseVisualStyleBackColor = True
+        'RadioButton9
+        Me.RadioButton9.AutoSize = True
+        Me.RadioButton9.Location = New System.Drawing.Point(12, 138)
+        Me.RadioButton9.Name = "RadioButton9"
+        Me.RadioButton9.TabIndex = 5
+        Me.RadioButton9.Text = "τyz"
+        Me.RadioButton9.UseVisualStyleBackColor = True
+        'RadioButton10
+        Me.RadioButton10.AutoSize = True
+        Me.RadioButton10.Location = New System.Drawing.Point(82, 42)
+        Me.RadioButton10.Name = "RadioButton10"
+        Me.RadioButton10.TabIndex = 6
+        Me.RadioButton10.Text = "τzx"
+        Me.RadioButton10.UseVisualStyleBackColor = True
+        'RadioButton11
+        Me.RadioButton11.AutoSize = True
+        Me.RadioButton11.Location = New System.Drawing.Point(82, 66)
+        Me.RadioButton11.Name = "RadioButton11"
+        Me.RadioButton11.TabIndex = 7
+        Me.RadioButton11.Text = "σmax"
+        Me.RadioButton11.UseVisualStyleBackColor = True
+        'RadioButton12
+        Me.RadioButton12.AutoSize = True
+        Me.RadioButton12.Location = New System.Drawing.Point(82, 90)
+        Me.RadioButton12.Name = "RadioButton12"
+        Me.RadioButton12.TabIndex = 8
+        Me.RadioButton12.Text = "σmin"
+        Me.RadioButton12.UseVisualStyleBackColor = True
+        'RadioButton13
+        Me.RadioButton13.AutoSize = True
+        Me.RadioButton13.Location = New System.Drawing.Point(82, 114)
+        Me.RadioButton13.Name = "RadioButton13"
+        Me.RadioButton13.TabIndex = 9
+        Me.RadioButton13.Text = "τmax"
+        Me.RadioButton13.UseVisualStyleBackColor = True
+        'RadioButton14
+        Me.RadioButton14.AutoSize = True
+        Me.RadioButton14.Location = New System.Drawing.Point(82, 138)
+        Me.RadioButton14.Name = "RadioButton14"
+        Me.RadioButton14.TabIndex = 10
+        Me.RadioButton14.Text = "σmises"
+        Me.RadioButton14.UseVisualStyleBackColor = True
         'Button7
         Me.Button7.BackColor = System.Drawing.SystemColors.GradientInactiveCaption
         Me.Button7.Location = New System.Drawing.Point(18, 86)
@@ -421,6 +542,7 @@ Partial Class HSt3Draw
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
         Me.BackColor = System.Drawing.SystemColors.ControlLightLight
         Me.ClientSize = New System.Drawing.Size(920, 632)
+        Me.Controls.Add(Me.GroupBox4)
         Me.Controls.Add(Me.Label18)
         Me.Controls.Add(Me.TextBox3)
         Me.Controls.Add(Me.Label7)
@@ -463,6 +585,8 @@ Partial Class HSt3Draw
         Me.GroupBox3.ResumeLayout(False)
         Me.GroupBox2.ResumeLayout(False)
         Me.GroupBox2.PerformLayout()
+        Me.GroupBox4.ResumeLayout(False)
+        Me.GroupBox4.PerformLayout()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -76,6 +76,13 @@ Partial Public Class HSt3Draw
     Dim Ymove As Single   'マウスドラッグにより移動した距離のＹ座標
 
     Dim XYfocus As Rectangle
+    ''' <summary>
+    ''' Stress mode, set by HSt3Pos1: faces are coloured from Tfd(node, material of the face's
+    ''' element), KdispBound is the stress column chosen in GroupBox4 (0 なし, 1 σx … 10 σmises),
+    ''' and the temperature-only controls are hidden.
+    ''' </summary>
+    Friend KindStress As Integer
+    Dim StressRadio() As RadioButton
 
     Public Sub New()
         MyBase.New()
@@ -394,7 +401,14 @@ Partial Public Class HSt3Draw
         ' Tu is reloaded only when data changed or the isotherm choice switched. KdispBoundb holds
         ' the choice from before ParamInp read the radio buttons, so a switch triggers exactly one
         ' reload.
-        If KmouseDchange > 0 Or (KdispBound > 0 And KdispBound <> KdispBoundb) Then
+        If KindStress > 0 Then
+            ' Tfd holds the stress column Kvalue; another choice reloads it from the result file.
+            If KdispBound > 0 And KdispBound <> Kvalue Then
+                Call CfileStressU(Fy, KdispBound, Tfd)
+                Kvalue = KdispBound
+            End If
+            KmouseDchange = 0
+        ElseIf KmouseDchange > 0 Or (KdispBound > 0 And KdispBound <> KdispBoundb) Then
             If KindTemp = 0 Then
                 nmatd = Npoint
             Else
@@ -840,13 +854,17 @@ Partial Public Class HSt3Draw
             End If
             yb3 = yb
         Next i2d
+        If KindStress > 0 Then gr.DrawString(StressRadio(KdispBound).Text, myfont, Brushes.Black, dx, yb3 - 20)
 
         '等温線図の表示
         For iff = 1 To NSdraw
             ic = KEorder(iff) : ic2b = KSorder(iff)
             If KindElem = 0 Then SurfaceSet(ic, ic2b, KsurfPoint)
             x1 = 0 : y1 = 0 : VD1 = 0
-            If KindTemp = 0 Then
+            If KindStress > 0 Then
+                For ib = 1 To ie1 : Tu(KsurfPoint(ib)) = Tfd(KsurfPoint(ib), NumMat(ic)) : Next ib
+            End If
+            If KindTemp = 0 Or KindStress > 0 Then
                 ' The face centre uses the 8-node serendipity weights: −0.25 on odd slots and 0.5
                 ' on even slots, which sum to 1. The same weights place the centre point on
                 ' screen.
@@ -1058,6 +1076,10 @@ Partial Public Class HSt3Draw
         If KdispENum = 0 Then CheckBox1.Checked = False Else CheckBox1.Checked = True
         If KdispPNum = 0 Then CheckBox2.Checked = False Else CheckBox2.Checked = True
         If KdispSNum = 0 Then CheckBox3.Checked = False Else CheckBox3.Checked = True
+        If KindStress > 0 Then
+            StressRadio(KdispBound).Checked = True
+            Exit Sub
+        End If
         Select Case KdispBound
             Case Is = 0
                 RadioButton1.Checked = True
@@ -1075,7 +1097,11 @@ Partial Public Class HSt3Draw
         If CheckBox2.Checked = True Then KdispPNum = 1 Else KdispPNum = 0
         If CheckBox3.Checked = True Then KdispSNum = 1 Else KdispSNum = 0
         KdispBoundb = KdispBound
-        If RadioButton1.Checked = True Then
+        If KindStress > 0 Then
+            For KdispBound = 10 To 1 Step -1
+                If StressRadio(KdispBound).Checked = True Then Exit For
+            Next
+        ElseIf RadioButton1.Checked = True Then
             KdispBound = 0
         ElseIf RadioButton2.Checked = True Then
             KdispBound = 1
@@ -1442,10 +1468,11 @@ Partial Public Class HSt3Draw
     End Sub
 
     Private Sub TriAngleSet()
-        Dim ib As Integer, is1 As Integer, ic As Integer
+        Dim ib As Integer, ic As Integer
 
+        ' Knum already holds node numbers (slot 3 is the face centre, 0).
         For ib = 1 To 3
-            is1 = Knum(ib) : ic = KsurfPoint(is1)
+            ic = Knum(ib)
             Xdumy(ib) = Xscreen(ic) : Ydumy(ib) = Yscreen(ic) : Zdumy(ib) = Tu(ic)
         Next ib
     End Sub
@@ -1640,7 +1667,7 @@ Partial Public Class HSt3Draw
                 Call MouseCalc() : i1 = KE1 : i2 = KE2
                 ' Ctrl with a box hands the selection to HSt3Draw2. KdrawElemOld keeps the flags,
                 ' and KDrawDatMod makes the Activated handler redraw when focus returns.
-                If KeyCtrl > 0 Then
+                If KeyCtrl > 0 And KindStress = 0 Then
                     For ix = i1 To i2 : KdrawElemOld(ix) = KdrawElem(ix) : Next ix
                     KDrawDatMod = 1
                     Dim hstdraw2 As New HSt3Draw2
@@ -1781,10 +1808,20 @@ Partial Public Class HSt3Draw
             Me.SetDesktopBounds(0, 0, 936, 670)
             Me.PictureBox1.Size = New Size(720, 450)
         End If
-        Call SpecSet() : Label1.Text = Title
+        If KindStress > 0 Then
+            ' Stress mode: σx first; the temperature-only controls are hidden.
+            StressRadio = New RadioButton() {RadioButton4, RadioButton5, RadioButton6, RadioButton7, RadioButton8, _
+                RadioButton9, RadioButton10, RadioButton11, RadioButton12, RadioButton13, RadioButton14}
+            GroupBox4.Visible = True : GroupBox2.Visible = False
+            CheckBox6.Visible = False : Label13.Visible = False : Label15.Visible = False
+            Kvalue = 0
+        Else
+            Call SpecSet()
+        End If
+        Label1.Text = Title
         ' The defaults apply only when no factors have been set yet.
         If DistFactor = 0 Then DistFactor = 3.0F : HFactor = 2.0F
-        KdispBound = 0 : KdispBoundb = 0 : KdispElem = 0
+        KdispBound = KindStress : KdispBoundb = 0 : KdispElem = 0
         ' ParamDisp must run before the first draw. DrawExecute reads the boxes back, and their
         ' designer text reads as 0.
         Call ParamDisp()

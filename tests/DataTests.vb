@@ -1,0 +1,39 @@
+Public Class DataTests
+
+    <Fact>
+    Public Sub ReadersLoadTheExamples()
+        TestUi.Run(Sub()
+                       LoadData("examples/barH.dat")
+                       Assert.Equal("examples/bar.csv", Fstruct)
+                       Assert.Equal(44, Npoint)
+                       Assert.Equal(3, Nelem)
+                       Assert.Equal(16, NboundP)
+                       Assert.Equal(30.0!, Xdata(44))
+                       Assert.Equal(200000.0!, EJoung(1, 1))
+                       Assert.Equal(0, KindTemp)
+                       Assert.Equal(0.00003!, Alpha(1, 3))
+                       Assert.Equal(100.0!, Temp(44))
+                       LoadData("examples/twoH.dat")
+                       Assert.Equal(1, KindTemp)
+                       Assert.Equal(2, Nmat)
+                       Assert.Equal(20.0!, TempInit(2))
+                       Assert.Equal(70.0!, Temp(2))
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DataCheckPassesAGoodModelAndReportsAMissingMaterial()
+        TestUi.Run(Sub()
+                       Dim num As Integer
+                       LoadData("examples/twoH.dat")
+                       DataCheck(0, num)
+                       Assert.Equal(0, num)
+                       Assert.Empty(Boxes)
+                       NumMat(2) = 3
+                       DataCheck(0, num)
+                       Assert.Equal(1, num)
+                       Assert.Contains("要素番号 2で 材料番号が 3になっています！", Boxes(0))
+                   End Sub)
+    End Sub
+
+End Class

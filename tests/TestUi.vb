@@ -1,0 +1,84 @@
+''' <summary>
+''' Runs test code on one thread of its own, as the program's forms expect, and answers the message
+''' boxes that the program shows, recording their texts. Nothing waits longer than the time given.
+''' </summary>
+Friend Module TestUi
+    Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private UiThread As System.Threading.Thread
+
+    ''' <summary>The texts (caption, then message) of the boxes answered during the last Run.</summary>
+    Friend Boxes As New List(Of String)
+    ''' <summary>The answer given to a Yes/No box during Run.</summary>
+    Friend Answer As DialogResult = DialogResult.Yes
+
+    Friend Sub Run(ByVal act As Action, Optional ByVal seconds As Integer = 120)
+        If UiThread Is Nothing Then
+            UiThread = New System.Threading.Thread(Sub()
+                                                       For Each a In Work.GetConsumingEnumerable()
+                                                           a()
+                                                       Next
+                                                   End Sub)
+            UiThread.IsBackground = True
+            UiThread.SetApartmentState(System.Threading.ApartmentState.STA)
+            UiThread.Start()
+        End If
+        Dim failure As Exception = Nothing
+        Dim done As New System.Threading.ManualResetEventSlim(False)
+        Work.Add(Sub()
+                     Boxes.Clear()
+                     Dim tm As New Timer With {.Interval = 100}
+                     AddHandler tm.Tick, AddressOf CloseBoxes
+                     tm.Start()
+                     Try
+                         Setup()
+                         act()
+                     Catch ex As Exception
+                         failure = ex
+                     End Try
+                     tm.Stop()
+                     tm.Dispose()
+                     done.Set()
+                 End Sub)
+        If Not done.Wait(seconds * 1000) Then Throw New TimeoutException("the test did not end in time")
+        If failure IsNot Nothing Then Throw New Exception(failure.ToString())
+    End Sub
+
+    Private Sub CloseBoxes(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms
+            If f.GetType().Name = "MessageBoxForm" Then
+                Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Boxes.Add(f.Text & ": " & CStr(fld.GetValue(f)))
+                f.DialogResult = Answer
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The program's start-up state (AnIsoHMenu_Load) with a work folder of its own, and the
+    ''' repository's root as the current folder so that the examples' paths resolve.
+    ''' </summary>
+    Private Sub Setup()
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until IO.Directory.Exists(IO.Path.Combine(d, "examples"))
+            d = IO.Path.GetDirectoryName(d.TrimEnd("/"c))
+        Loop
+        IO.Directory.SetCurrentDirectory(d)
+        DirOpen = IO.Path.Combine(IO.Path.GetTempPath(), "anisoh-tests")
+        IO.Directory.CreateDirectory(DirOpen)
+        Cr = Chr(13) & Chr(10)
+        KdataBackup = 0
+        KindBatch = 1
+        Answer = DialogResult.Yes
+    End Sub
+
+    ''' <summary>Loads a data file and its structure file with the program's own readers.</summary>
+    Friend Sub LoadData(ByVal fdat As String)
+        Dim t As String = ""
+        Fm = fdat
+        DfileInputU(Fm, 0)
+        AnIsoFEMFileU(Fstruct, t)
+        DfileInputU(Fm, 1)
+        Elem3DPrep()
+    End Sub
+End Module

@@ -20,6 +20,11 @@ Public Class AnIsoHCal3
     Private StMax(10) As Single
     Private TempIG(27) As Double
     Private Tf() As Double
+    ''' <summary>
+    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
+    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' </summary>
+    Private Fth() As Double
     Private Tk() As Double
     Private Tp(,) As Double
     Private Tr(20, 27) As Single
@@ -113,8 +118,8 @@ Public Class AnIsoHCal3
 
     ''' <summary>
     ''' Reaction at each restrained node: for every element using the node, the element stiffness
-    ''' times its displacements is formed and that node's rows are summed. Directions that are not
-    ''' restrained print 0.
+    ''' times its displacements is formed and that node's rows are summed, less the thermal load
+    ''' Fth. Directions that are not restrained print 0.
     ''' </summary>
     Private Sub BForceCalc()
         '     静的平衡式による拘束境界上の節点反力の計算
@@ -180,6 +185,7 @@ Public Class AnIsoHCal3
             Next
             str1 = Str(kt)
             For j = 1 To Ndim
+                g(j) = g(j) - Fth(Ndim * (kt - 1) + j)
                 If Jdirect(jp, j) = 0 Then g(j) = 0.0
                 str1 = str1 & ",  " & Str(g(j))
             Next
@@ -215,8 +221,8 @@ Public Class AnIsoHCal3
     End Sub
     ''' <summary>
     ''' Plain conjugate gradient after the same diagonal scaling as ICCGsolver. erhs is just a copy
-    ''' of the residual. It runs at most nx iterations with the same stop test, so nx must be at
-    ''' least 6 for it ever to stop converged.
+    ''' of the residual. It runs at most 2·nx iterations with the same stop test, since in floating
+    ''' point CG needs somewhat more than nx.
     ''' </summary>
     Private Sub CGsolver(ByVal mb As Integer, ByVal nx As Integer, ByVal numef As Integer)
         'Complete Cholesky Decomposition with Conjugate Gradient Method
@@ -253,7 +259,7 @@ Public Class AnIsoHCal3
         ' With Fw1 = 0 and Fw2 = 100 this sets the bar to 50.
         ProgressBar1.Value = 100 * timr1 / Fw2
         '     LDU分解の実施
-        mx = nx
+        mx = 2 * nx
         release = 0.00000001
         Dim dvec(nx), erhs(nx), evec(nx), rvec(nx) As Double
         bun = 0.0
@@ -381,6 +387,10 @@ Public Class AnIsoHCal3
                         ' shear part. Each term goes to the node's x, y or z equation and is
                         ' skipped when that component is fixed at zero.
                         For mp = 1 To 20
+                            k = 3 * (NNelem(ie, mp) - 1)
+                            Fth(k + 1) = Fth(k + 1) + Dx(mp) * tr(1)
+                            Fth(k + 2) = Fth(k + 2) + Dy(mp) * tr(2)
+                            Fth(k + 3) = Fth(k + 3) + Dz(mp) * tr(3)
                             ie1 = 3 * (mp - 1) + 1
                             jj = NPrefer(ie1)
                             If jj > 0 Then
@@ -838,7 +848,7 @@ labelS:
                                     su2 = termw * Shape(j)
 
                                     jp = NNelem(i, j)
-                                    ke = Ndim * (Kcomp(jp) - 1)
+                                    ke = Ndim * (jp - 1)
                                     ns = ke + mr1
                                     If Lcomp(ns) > 0 Then Tf(Lcomp(ns)) = Tf(Lcomp(ns)) + su2 * wv2 * xrot
                                     ns = ke + mr2
@@ -1579,6 +1589,7 @@ labelS:
 
         Dim kb, ie As Integer
         kb = 0
+        ReDim Fth(Ndim * Npoint)
         For ie = 1 To Nelem
             Call ElemMatrix(ie, -1, kb)
         Next

@@ -33,6 +33,11 @@ Public Class AnIsoHCal4
     Dim Spoint(,) As Double
     Dim StMax(10) As Single
     Dim Tf() As Double
+    ''' <summary>
+    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
+    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' </summary>
+    Dim Fth() As Double
     Dim Tfbuf() As Double
     Dim Tk(,) As Double
     Dim Tp(,) As Double
@@ -43,7 +48,8 @@ Public Class AnIsoHCal4
     Dim Vdirect(,) As Double
     ''' <summary>
     ''' For each restrained node, sums K_e u_e over every element containing it, scanning all
-    ''' elements per node (Nbound × Nelem). K is the D cache and starts at 0.
+    ''' elements per node (Nbound × Nelem), less the thermal load Fth. K is the D cache and starts
+    ''' at 0.
     ''' </summary>
     Private Sub BForceCalc()
         '--------------------------------------
@@ -120,6 +126,7 @@ Public Class AnIsoHCal4
 
             [CStr] = Str$(IP)
             For I = 1 To AnIsoHCom.Ndim
+                Fa(I) = Fa(I) - Fth(AnIsoHCom.Ndim * (IP - 1) + I)
                 ' Directions that are not restrained are printed as 0.
                 If (Jdirect(J, I) = 0) Then Fa(I) = 0.0#
                 [CStr] = [CStr] & ",  " & Str$(Fa(I))
@@ -219,6 +226,10 @@ Public Class AnIsoHCal4
                         ' Spreads Tt through Bᵀ: node i's x, y and z equations receive Dx, Dy, Dz
                         ' times the matching component. NPrefer 0 marks a DOF fixed at zero.
                         For i = 1 To 20
+                            j = 3 * (AnIsoHCom.NNelem(IE, i) - 1)
+                            Fth(j + 1) = Fth(j + 1) + AnIsoHCom.Dx(i) * Tt(1)
+                            Fth(j + 2) = Fth(j + 2) + AnIsoHCom.Dy(i) * Tt(2)
+                            Fth(j + 3) = Fth(j + 3) + AnIsoHCom.Dz(i) * Tt(3)
                             j = 3 * (i - 1)
 
                             p = AnIsoHCom.NPrefer(j + 1)
@@ -1137,6 +1148,7 @@ Public Class AnIsoHCal4
         J = 0
         System.Windows.Forms.Application.DoEvents()
         IT = 0
+        ReDim Fth(AnIsoHCom.Ndim * AnIsoHCom.Npoint)
         For I = 1 To AnIsoHCom.Nelem
             K = 0
             Call ElemMatrix(I, -1, J, mh, 0, 0, 0, K)

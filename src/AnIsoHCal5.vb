@@ -45,8 +45,13 @@ Public Class AnIsoHCal5
     Private Tr(20, 27) As Single
     Private VBfix() As Double, Vdirect(,) As Double
     ''' <summary>
+    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
+    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' </summary>
+    Private Fth() As Double
+    ''' <summary>
     ''' The reaction at each constrained node is the sum, over every element touching it, of that
-    ''' node's rows of K_e·u_e. Directions not fixed print as 0.
+    ''' node's rows of K_e·u_e, less the thermal load Fth. Directions not fixed print as 0.
     ''' </summary>
     Private Sub BForceCalc()
         Dim b1 As String
@@ -109,6 +114,7 @@ Public Class AnIsoHCal5
             Next ne
             b1 = Str(mfix)
             For j = 1 To AnIsoHCom.Ndim
+                Rbfo(j) = Rbfo(j) - Fth(AnIsoHCom.Ndim * (mfix - 1) + j)
                 If Jdirect(k, j) = 0 Then Rbfo(j) = 0.0
                 b1 = b1 & ",  " & Str(Rbfo(j))
             Next j
@@ -188,6 +194,10 @@ Public Class AnIsoHCal5
                         ' D has no normal–shear coupling, so the thermal stress has no shear part
                         ' and only rows 1–3 of B contribute. Equation number 0 is skipped.
                         For idim = 1 To 20
+                            kd = 3 * (AnIsoHCom.NNelem(ie, idim) - 1)
+                            Fth(kd + 1) = Fth(kd + 1) + AnIsoHCom.Dx(idim) * spx(1)
+                            Fth(kd + 2) = Fth(kd + 2) + AnIsoHCom.Dy(idim) * spx(2)
+                            Fth(kd + 3) = Fth(kd + 3) + AnIsoHCom.Dz(idim) * spx(3)
                             kd = 3 * (idim - 1)
                             ncode = AnIsoHCom.NPrefer(kd + 1)
                             If ncode > 0 Then Tf(ncode) = Tf(ncode) + AnIsoHCom.Dx(idim) * spx(1)
@@ -1024,6 +1034,7 @@ Public Class AnIsoHCal5
         ndef = 0
         Application.DoEvents()
         kp = 0
+        ReDim Fth(AnIsoHCom.Ndim * AnIsoHCom.Npoint)
         For ie = 1 To AnIsoHCom.Nelem
             ElemMatrix(ie, -1, ndef, mh)
             ' Messages are pumped every 100 elements to keep the window responsive.

@@ -2279,14 +2279,10 @@ Module AnIsoHCom
     End Sub
 
     ''' <summary>
-    ''' Returns free physical memory in kilobytes, read from the Windows "Memory / Available KBytes"
-    ''' performance counter.
+    ''' Returns free physical memory in kilobytes, read through the VB runtime.
     ''' </summary>
     Public Function FreeMemoryGet() As Single
-        Dim perf As New System.Diagnostics.PerformanceCounter
-        perf.CategoryName = "Memory"
-        perf.CounterName = "Available KBytes"
-        FreeMemoryGet = perf.NextValue
+        FreeMemoryGet = CSng(My.Computer.Info.AvailablePhysicalMemory / 1024)
     End Function
 
     ''' <summary>

@@ -1,0 +1,88 @@
+Public Class CalcTests
+
+    ''' <summary>
+    ''' Runs 解析計算の実行 as the menu does: the form's boxes, the method's radio button and 実行.
+    ''' Returns the result file's path.
+    ''' </summary>
+    Friend Shared Function RunCalc(ByVal fdat As String, ByVal method As Integer) As String
+        Fm = fdat : Fy = ""
+        Dim calc As New AnIsoHCalc
+        calc.Show()
+        Dim radios() As RadioButton = {calc.RadioButton1, calc.RadioButton2, calc.RadioButton3, calc.RadioButton4}
+        radios(method).Checked = True
+        calc.TextBox2.Text = IO.Path.Combine(DirOpen, IO.Path.GetFileNameWithoutExtension(fdat) & method & ".rep")
+        calc.Button1.PerformClick()
+        Return Fy
+    End Function
+
+    ''' <summary>The rows of the first block after the marker line and its header, as numbers.</summary>
+    Friend Shared Function Block(ByVal frep As String, ByVal marker As String, Optional ByVal nth As Integer = 1) As List(Of Double())
+        Dim rows As New List(Of Double())
+        Dim lines() As String = IO.File.ReadAllLines(frep)
+        Dim i As Integer = -1
+        For k As Integer = 1 To nth
+            i = Array.IndexOf(lines, marker, i + 1)
+        Next
+        For i = i + 2 To lines.Length - 1
+            Dim f() As String = lines(i).Split(","c)
+            If Len(f(0)) > 10 Or f.Length < 2 Then Exit For
+            rows.Add(Array.ConvertAll(f, Function(x) Val(x)))
+        Next
+        Return rows
+    End Function
+
+    ''' <summary>Node rows of a block by node number (the last row of a node wins).</summary>
+    Friend Shared Function ByNode(ByVal rows As List(Of Double())) As Dictionary(Of Integer, Double())
+        Dim d As New Dictionary(Of Integer, Double())
+        For Each r In rows : d(CInt(r(0))) = r : Next
+        Return d
+    End Function
+
+    Private Shared Sub Near(ByVal expected As Double, ByVal actual As Double, Optional ByVal tol As Double = 0.05)
+        Assert.True(Math.Abs(expected - actual) <= tol, "expected " & expected & ", got " & actual)
+    End Sub
+
+    <Fact>
+    Public Sub EachMethodGivesTheAnswersOfBarAndTwo()
+        TestUi.Run(Sub()
+                       For m = 0 To 3
+                           Dim f = RunCalc("examples/barH.dat", m)
+                           For Each r In Block(f, "＊＊ 節点応力の出力 ＊＊")
+                               Near(-200, r(1))
+                               For c = 2 To 6 : Near(0, r(c)) : Next
+                           Next
+                           Dim u = ByNode(Block(f, "＊＊ 変位の出力 ＊＊"))
+                           Near(0.023, u(44)(2), 0.000001) : Near(0.038, u(44)(3), 0.000001)
+                           Dim re = ByNode(Block(f, "＊＊ 拘束境界の節点反力 ＊＊"))
+                           Near(-1666.67, re(1)(1), 0.1) : Near(6666.67, re(2)(1), 0.1) : Near(1666.67, re(44)(1), 0.1)
+                           Near(0, re(1)(2)) : Near(0, re(1)(3)) : Near(0, re(6)(3))
+
+                           f = RunCalc("examples/twoH.dat", m)
+                           For k = 1 To 2
+                               For Each r In Block(f, "＊＊ 節点応力の出力 ＊＊", k)
+                                   Near(-133.333, r(1)) : Near(0, r(2)) : Near(0, r(4))
+                               Next
+                           Next
+                           u = ByNode(Block(f, "＊＊ 変位の出力 ＊＊"))
+                           Near(0.0033333, u(13)(1), 0.000001) : Near(0, u(13)(2), 0.000001)
+                           re = ByNode(Block(f, "＊＊ 拘束境界の節点反力 ＊＊"))
+                           Near(-1111.11, re(1)(1), 0.1) : Near(4444.44, re(2)(1), 0.1)
+                       Next
+                   End Sub, 600)
+    End Sub
+
+    <Fact>
+    Public Sub AFreeBarHasNoStressesAndNoReactions()
+        TestUi.Run(Sub()
+                       Dim f = RunCalc("examples/barfreeH.dat", 0)
+                       For Each r In Block(f, "＊＊ 節点応力の出力 ＊＊")
+                           For c = 1 To 10 : Near(0, r(c)) : Next
+                       Next
+                       For Each r In Block(f, "＊＊ 拘束境界の節点反力 ＊＊")
+                           For c = 1 To 3 : Near(0, r(c)) : Next
+                       Next
+                       Dim u = ByNode(Block(f, "＊＊ 変位の出力 ＊＊"))
+                       Near(0.03, u(44)(1), 0.000001) : Near(0.02, u(44)(2), 0.000001)
+                   End Sub, 300)
+    End Sub
+End Class

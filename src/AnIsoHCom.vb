@@ -387,14 +387,14 @@ Module AnIsoHCom
     ''' Turns ratio (largest displacement / model size) into a display magnification. The largest
     ''' displacement is then drawn at about 5% of the model size, kept to two significant digits and
     ''' never below 1. Example: ratio 0.0002 gives 0.05/0.0002 = 250, kept as 25 × 10 = 250; ratio
-    ''' 0.1 gives 0.5, so 1 is used.
+    ''' 0.1 gives 0.5, so 1 is used, as it is for a ratio of 0 (no displacement at all).
     ''' </summary>
     Public Sub AdjustRatio(ByRef ratio As Single)
         Dim d1, d2 As Single
         Dim ix As Integer
 
         d1 = 0.05 / ratio
-        If d1 < 1.0 Then
+        If d1 < 1.0 Or ratio = 0 Then
             ratio = 1
             Exit Sub
         End If
@@ -3468,13 +3468,15 @@ Module AnIsoHCom
     ''' <summary>
     ''' Finds the decade used by RoundTreat. Values of 1 or more get kind 0, with nb divisions by
     ''' 10; smaller values get kind 1, with nb multiplications by 10. Because CInt rounds, 0.006
-    ''' stops at 0.6 with nb = 2, while 0.003 goes on to 3 with nb = 3.
+    ''' stops at 0.6 with nb = 2, while 0.003 goes on to 3 with nb = 3. For 0 (a group whose values
+    ''' are all 0, which any step keeps) nb is 0 and kind is left as it is.
     ''' </summary>
     Public Sub RoundPrep(ByRef kind As Integer, ByRef nb As Integer, ByVal zb As Single)
         Dim xd As Single
 
         xd = zb
         nb = 0
+        If zb = 0 Then Exit Sub
         If CInt(Int(xd)) > 0 Then
             kind = 0
             Do

@@ -133,7 +133,7 @@ Public Class AnIsoHPost
             ' The rounded copy goes to a work file first because the save dialog defaults to Fy,
             ' the file ResFileMakeU is still reading. It replaces the target only after the read
             ' is closed.
-            Str1 = DirOpen & "ResFileBuf.dat"
+            Str1 = DirOpen & "\ResFileBuf.dat"
             ResFileMakeU(Fy, Str1, kind, nx)
             If File.Exists(Str2) Then File.Delete(Str2)
             File.Copy(Str1, Str2)

@@ -901,14 +901,9 @@ Public Class FEM3Pos6
                             KmouseDrag = 1
                         End If
                         Xmb = e.X : Ymb = e.Y            ' モニター座標系座標i、j　　ドラッグスタート点　MouseDown
+                        ' Xmouse(1), Ymouse(1) stays the press point; the corners are ordered
+                        ' where the box is used.
                         Xmouse(2) = Xmb : Ymouse(2) = Ymb
-                        '     マウスドラッグ開始と終点座標の交換（最小<最大へ）
-                        If Xmouse(1) > Xmouse(2) Then
-                            temp = Xmouse(1) : Xmouse(1) = Xmouse(2) : Xmouse(2) = temp
-                        End If
-                        If Ymouse(1) > Ymouse(2) Then
-                            temp = Ymouse(1) : Ymouse(1) = Ymouse(2) : Ymouse(2) = temp
-                        End If
                         '     XYフォーカス矩形の描画
                         XYfocus.X = Xmouse(1) : XYfocus.Y = Ymouse(1)
                         XYfocus.Width = Xmouse(2) - Xmouse(1)
@@ -1020,12 +1015,12 @@ Public Class FEM3Pos6
                     Call InitDrawExe()
                     Xmouse(1) = Xmouse(2) : Ymouse(1) = Ymouse(2)
                 End If
-            Else
+            ElseIf KmouseDrag > 1 Then
                 kc = 0
                 KindRot = 0
                 DrawFocusRect(g2)
-                rxt = Xmouse(1) : ryt = Ymouse(1)
-                rxb = Xmouse(2) : ryb = Ymouse(2)
+                rxt = Math.Min(Xmouse(1), Xmouse(2)) : ryt = Math.Min(Ymouse(1), Ymouse(2))
+                rxb = Math.Max(Xmouse(1), Xmouse(2)) : ryb = Math.Max(Ymouse(1), Ymouse(2))
                 kcx = MsgBox("選択領域を拡大しますか？", MsgBoxStyle.YesNo, "画像の拡大")
                 If kcx = vbYes Then
                     ' The rectangle corners go from control pixels back to unscaled bitmap pixels,
@@ -1128,7 +1123,6 @@ Public Class FEM3Pos6
         gr.DrawString(KPoint, FSt, brush, 20, 100)
 
         gr.DrawImage(PictureBox1.Image, 20, 120, 600, 450)
-        gr.Dispose()
     End Sub
 
 
@@ -1222,11 +1216,11 @@ Public Class FEM3Pos6
     End Sub
 
     Private Sub RadioButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.Click
-        KrearTreat = 0
+        KrearTreat = 0 : KparamChange = 1
     End Sub
 
     Private Sub RadioButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton2.Click
-        KrearTreat = 1
+        KrearTreat = 1 : KparamChange = 1
     End Sub
 
     '    ***********************************************************

@@ -167,6 +167,8 @@ Partial Public Class HSt3Draw
             DistFactor = DistFStore(Nstore)
             HFactor = HFactStore(Nstore)
             KdispBound = KdispBStore(Nstore)
+            ' The restored choice is reloaded into Tu.
+            KmouseDchange = 1
             Call ParamDisp()
             Dim ie As Integer
             ' Only flags inside the restored KE1..KE2 range are copied back; flags outside it keep
@@ -935,8 +937,9 @@ Partial Public Class HSt3Draw
             Else
                 VD2 = Tu(NumMat(ic))
                 ' A per-material value maps to the nearest level. Example: scale 0–100 with ndiv
-                ' 10 and value 37 gives CInt(3.7) = 4, colour index 204.
-                i2d = CInt(ndiv * (VD2 - z1) / Del)
+                ' 10 and value 37 gives CInt(3.7) = 4, colour index 204. A uniform field (Del 0)
+                ' takes the top level, as the per-node path gives it.
+                If Del = 0 Then i2d = ndiv Else i2d = CInt(ndiv * (VD2 - z1) / Del)
                 Kstd(i2d) = CInt(511 * i2d / ndiv) : Call ColorSet(Kstd(i2d), colorm) : Dim mypen As New Pen(colorm)
                 For ib = 1 To ie1
                     ik = KsurfPoint(ib) : xd = Xscreen(ik) : yd = Yscreen(ik) : Call XYCalc(xd, yd)
@@ -1564,14 +1567,9 @@ Partial Public Class HSt3Draw
                         If KmouseDrag > 1 Then
                             Call DrawFocusRect2() : KmouseDrag = 1
                         End If
+                        ' Xmouse(1), Ymouse(1) stays the press point; the corners are ordered
+                        ' where the box is used.
                         Xmb = e.X : Ymb = e.Y : Xmouse(2) = Xmb : Ymouse(2) = Ymb
-                        ' Corners are swapped so that Xmouse(1), Ymouse(1) is the top-left corner.
-                        If Xmouse(1) > Xmouse(2) Then
-                            pdiff = CInt(Xmouse(1)) : Xmouse(1) = Xmouse(2) : Xmouse(2) = pdiff
-                        End If
-                        If Ymouse(1) > Ymouse(2) Then
-                            pdiff = CInt(Ymouse(1)) : Ymouse(1) = Ymouse(2) : Ymouse(2) = pdiff
-                        End If
                         XYfocus.X = CInt(Xmouse(1)) : XYfocus.Y = CInt(Ymouse(1))
                         XYfocus.Width = CInt(Xmouse(2) - Xmouse(1)) : XYfocus.Height = CInt(Ymouse(2) - Ymouse(1))
                         Call DrawFocusRect2()
@@ -1656,10 +1654,11 @@ Partial Public Class HSt3Draw
                     KparamChange = 2 : Call InitDrawExe()
                     Xmouse(1) = Xmouse(2) : Ymouse(1) = Ymouse(2)
                 End If
-            Else
+            ElseIf KmouseDrag > 1 Then
                 istart = 0 : KindRot = 0
                 Call DrawFocusRect(gr)
-                Xa = Xmouse(1) : Ya = Ymouse(1) : Xb = Xmouse(2) : Yb = Ymouse(2)
+                Xa = Math.Min(Xmouse(1), Xmouse(2)) : Ya = Math.Min(Ymouse(1), Ymouse(2))
+                Xb = Math.Max(Xmouse(1), Xmouse(2)) : Yb = Math.Max(Ymouse(1), Ymouse(2))
                 ' The box corners are converted from display to bitmap coordinates before
                 ' MouseCalc.
                 Xmouse(1) = (Xa - Xmove) / DrawRatio : Ymouse(1) = (Ya - Ymove) / DrawRatio
@@ -1752,7 +1751,6 @@ Partial Public Class HSt3Draw
         syorimoji = syorimoji & Str(HFactor)
         g.DrawString(syorimoji, Fsyori2, Bsyori, 20, 60)
         g.DrawImage(PictureBox1.Image, 20, 80, 600, 450)
-        g.Dispose()
     End Sub
 
     ''' <summary>

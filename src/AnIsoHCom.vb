@@ -963,8 +963,8 @@ Module AnIsoHCom
                     astr(num) = tx & " 節点番号" & Str(m) & "は定義されていません！"
                     If num = 10 Then
                         ErrorDisp(1, num, astr)
+                        Exit Sub
                     End If
-                    Exit Sub
                 End If
 
                 If k < np Then
@@ -1550,42 +1550,42 @@ Module AnIsoHCom
 
         Dim n1 As Integer
         Dim fs As New System.IO.StreamWriter(fxx)
-        Dim str As String
+        Dim sbuf As String
 
-        str = "プログラム名,AnIsoHeatSt"
-        fs.WriteLine(str)
+        sbuf = "プログラム名,AnIsoHeatSt"
+        fs.WriteLine(sbuf)
 
         'タイトル
         fs.WriteLine(Title)
 
-        str = "[AnIsoFEM構造ﾌｧｲﾙ]," & Fstruct
-        fs.WriteLine(str)
+        sbuf = "[AnIsoFEM構造ﾌｧｲﾙ]," & Fstruct
+        fs.WriteLine(sbuf)
 
         '温度設定方式　（0:節点　1:材料)
-        str = "温度設定方式（0:節点、1:材料）," & Str(KindTemp)
-        fs.WriteLine(str)
+        sbuf = "温度設定方式（0:節点、1:材料）," & Str(KindTemp)
+        fs.WriteLine(sbuf)
 
         '		材料特性
         fs.WriteLine("＜材料番号、αx、αy、αz＞")
         For n1 = 1 To Nmat
-            str = Str(n1) & "," & Str(Alpha(n1, 1)) & ","
-            str += Str(Alpha(n1, 2)) & "," & Str(Alpha(n1, 3))
-            fs.WriteLine(str)
+            sbuf = Str(n1) & "," & Str(Alpha(n1, 1)) & ","
+            sbuf += Str(Alpha(n1, 2)) & "," & Str(Alpha(n1, 3))
+            fs.WriteLine(sbuf)
         Next
 
         If KindTemp = 0 Then
             fs.WriteLine("＜節点番号、初期温度、負荷温度＞")
             For n1 = 1 To Npoint
-                str = Str(n1) & ",  " & Str(TempInit(n1))
-                str = str & ",  " & Str(Temp(n1))
-                fs.WriteLine(str)
+                sbuf = Str(n1) & ",  " & Str(TempInit(n1))
+                sbuf = sbuf & ",  " & Str(Temp(n1))
+                fs.WriteLine(sbuf)
             Next
         Else
             fs.WriteLine("＜材料番号、初期温度、負荷温度＞")
             For n1 = 1 To Nmat
-                str = Str(n1) & ",  " & Str(TempInit(n1))
-                str = str & ",  " & Str(Temp(n1))
-                fs.WriteLine(str)
+                sbuf = Str(n1) & ",  " & Str(TempInit(n1))
+                sbuf = sbuf & ",  " & Str(Temp(n1))
+                fs.WriteLine(sbuf)
             Next
         End If
 
@@ -1594,8 +1594,8 @@ Module AnIsoHCom
 
         ' The confirmation is shown only after the file is closed; a write failure raises before
         ' it.
-        str = "データをファイルへ保存しました。"
-        MsgBox(str, MsgBoxStyle.OkOnly, "ファイル保存完了")
+        sbuf = "データをファイルへ保存しました。"
+        MsgBox(sbuf, MsgBoxStyle.OkOnly, "ファイル保存完了")
 
     End Sub
 

@@ -36,4 +36,39 @@ Public Class DataTests
                    End Sub)
     End Sub
 
+    <Fact>
+    Public Sub SaveAndLoadKeepTheDataPerNodeAndPerMaterial()
+        TestUi.Run(Sub()
+                       For Each fdat In {"examples/barH.dat", "examples/twoH.dat"}
+                           LoadData(fdat)
+                           Dim kind As Integer = KindTemp
+                           Title = "changed title"
+                           Alpha(1, 2) = 0.0000125!
+                           TempInit(1) = -12.5! : Temp(Temp.Length - 1) = 250.0!
+                           Dim f As String = IO.Path.Combine(DirOpen, "saved.dat")
+                           DfileOutU(f)
+                           Title = "" : Fstruct = "" : KindTemp = 1 - kind
+                           LoadData(f)
+                           Assert.Equal("changed title", Title)
+                           Assert.Equal(fdat.Replace("H.dat", ".csv"), Fstruct)
+                           Assert.Equal(kind, KindTemp)
+                           Assert.Equal(0.0000125!, Alpha(1, 2))
+                           Assert.Equal(-12.5!, TempInit(1))
+                           Assert.Equal(250.0!, Temp(Temp.Length - 1))
+                       Next
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DataCheckReportsAnUndefinedNode()
+        TestUi.Run(Sub()
+                       Dim num As Integer
+                       LoadData("examples/barH.dat")
+                       NNelem(3, 5) = 0
+                       DataCheck(0, num)
+                       Assert.True(num > 0)
+                       Assert.Contains("要素番号 3の 節点番号 0は定義されていません！", Boxes(0))
+                   End Sub)
+    End Sub
+
 End Class

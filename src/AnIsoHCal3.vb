@@ -21,10 +21,11 @@ Public Class AnIsoHCal3
     Private TempIG(27) As Double
     Private Tf() As Double
     ''' <summary>
-    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
-    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' Every applied load (nodal, coordinate, surface, body and the thermal load of InitStrain) at
+    ''' every node component, restrained ones included, indexed as Lcomp is. BForceCalc takes it off
+    ''' K·u to give the reactions.
     ''' </summary>
-    Private Fth() As Double
+    Private Fload() As Double
     Private Tk() As Double
     Private Tp(,) As Double
     Private Tr(20, 27) As Single
@@ -118,8 +119,8 @@ Public Class AnIsoHCal3
 
     ''' <summary>
     ''' Reaction at each restrained node: for every element using the node, the element stiffness
-    ''' times its displacements is formed and that node's rows are summed, less the thermal load
-    ''' Fth. Directions that are not restrained print 0.
+    ''' times its displacements is formed and that node's rows are summed, less the applied load
+    ''' Fload. Directions that are not restrained print 0.
     ''' </summary>
     Private Sub BForceCalc()
         '     静的平衡式による拘束境界上の節点反力の計算
@@ -185,7 +186,7 @@ Public Class AnIsoHCal3
             Next
             str1 = Str(kt)
             For j = 1 To Ndim
-                g(j) = g(j) - Fth(Ndim * (kt - 1) + j)
+                g(j) = g(j) - Fload(Ndim * (kt - 1) + j)
                 If Jdirect(jp, j) = 0 Then g(j) = 0.0
                 str1 = str1 & ",  " & Str(g(j))
             Next
@@ -388,9 +389,9 @@ Public Class AnIsoHCal3
                         ' skipped when that component is fixed at zero.
                         For mp = 1 To 20
                             k = 3 * (NNelem(ie, mp) - 1)
-                            Fth(k + 1) = Fth(k + 1) + Dx(mp) * tr(1)
-                            Fth(k + 2) = Fth(k + 2) + Dy(mp) * tr(2)
-                            Fth(k + 3) = Fth(k + 3) + Dz(mp) * tr(3)
+                            Fload(k + 1) = Fload(k + 1) + Dx(mp) * tr(1)
+                            Fload(k + 2) = Fload(k + 2) + Dy(mp) * tr(2)
+                            Fload(k + 3) = Fload(k + 3) + Dz(mp) * tr(3)
                             ie1 = 3 * (mp - 1) + 1
                             jj = NPrefer(ie1)
                             If jj > 0 Then
@@ -737,6 +738,7 @@ labelS:
                 ke = Ndim * (kp - 1)
                 For kcomp = 1 To Ndim
                     k1 = ke + kcomp
+                    Fload(k1) = Fload(k1) + Shape(ip) * ForceA(j, kcomp)
                     If Lcomp(k1) > 0 Then
                         Tf(Lcomp(k1)) = Tf(Lcomp(k1)) + Shape(ip) * ForceA(j, kcomp)
                     End If
@@ -756,6 +758,7 @@ labelS:
                 k = k + 1
                 ' Assigns rather than adds: if a node appears twice in KPforce the last entry
                 ' wins, and anything already in Tf for that component is replaced.
+                Fload(k) = Force(i, j)
                 If Lcomp(k) > 0 Then Tf(Lcomp(k)) = Force(i, j)
             Next
         Next
@@ -850,8 +853,10 @@ labelS:
                                     jp = NNelem(i, j)
                                     ke = Ndim * (jp - 1)
                                     ns = ke + mr1
+                                    Fload(ns) = Fload(ns) + su2 * wv2 * xrot
                                     If Lcomp(ns) > 0 Then Tf(Lcomp(ns)) = Tf(Lcomp(ns)) + su2 * wv2 * xrot
                                     ns = ke + mr2
+                                    Fload(ns) = Fload(ns) + su2 * wv2 * yrot
                                     If Lcomp(ns) > 0 Then Tf(Lcomp(ns)) = Tf(Lcomp(ns)) + su2 * wv2 * yrot
                                 Next
                             End If
@@ -871,6 +876,7 @@ labelS:
                     For jp = 1 To 3
                         ke = ke + 1
                         alxg = work1 * GravMulti(jp)
+                        Fload(ke) = Fload(ke) + alxg
                         If Lcomp(ke) > 0 Then Tf(Lcomp(ke)) = Tf(Lcomp(ke)) + alxg
                     Next
                 Next
@@ -968,6 +974,7 @@ labelS:
                             For kcomp = 1 To 3
                                 k = k + 1
                                 ' Subtracted, so a positive Pnorm pushes along -p.
+                                Fload(k) = Fload(k) - rx * p(kcomp)
                                 If Lcomp(k) > 0 Then Tf(Lcomp(k)) = Tf(Lcomp(k)) - rx * p(kcomp)
                             Next
                         Next
@@ -1358,7 +1365,15 @@ labelS:
         Next
 
         '     拘束条件を誘導型対称マトリックスの形で組み込まれた節点荷重
-        ReDim Tf(Neff)
+        ReDim Tf(Neff), Fload(Nall)
+        '     ガウスごとの点の位置 (PosGaus)
+        PosGaus(3) = 0.7745967
+        PosGaus(1) = -PosGaus(3)
+        PosGaus(2) = 0.0
+        '     ガウスごとの点の重み (WeightG)
+        WeightG(1) = 0.5555556
+        WeightG(3) = WeightG(1)
+        WeightG(2) = 0.8888889
         '     節点荷重の入力（座標定義）
         If Nforce > 0 Then
             ' FLoadSet assigns rather than adds, so it must run before the other load routines,
@@ -1381,14 +1396,6 @@ labelS:
             Call GLoadSet()
         End If
 
-        '     ガウスごとの点の位置 (PosGaus)
-        PosGaus(3) = 0.7745967
-        PosGaus(1) = -PosGaus(3)
-        PosGaus(2) = 0.0
-        '     ガウスごとの点の重み (WeightG)
-        WeightG(1) = 0.5555556
-        WeightG(3) = WeightG(1)
-        WeightG(2) = 0.8888889
     End Sub
     ''' <summary>
     ''' Builds sparse storage for the symmetric stiffness matrix, lower triangle only, row by row.
@@ -1589,7 +1596,6 @@ labelS:
 
         Dim kb, ie As Integer
         kb = 0
-        ReDim Fth(Ndim * Npoint)
         For ie = 1 To Nelem
             Call ElemMatrix(ie, -1, kb)
         Next

@@ -34,10 +34,11 @@ Public Class AnIsoHCal4
     Dim StMax(10) As Single
     Dim Tf() As Double
     ''' <summary>
-    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
-    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' Every applied load (nodal, coordinate, surface, body and the thermal load of InitStrain) at
+    ''' every node component, restrained ones included, indexed as Lcomp is. BForceCalc takes it off
+    ''' K·u to give the reactions.
     ''' </summary>
-    Dim Fth() As Double
+    Dim Fload() As Double
     Dim Tfbuf() As Double
     Dim Tk(,) As Double
     Dim Tp(,) As Double
@@ -48,7 +49,7 @@ Public Class AnIsoHCal4
     Dim Vdirect(,) As Double
     ''' <summary>
     ''' For each restrained node, sums K_e u_e over every element containing it, scanning all
-    ''' elements per node (Nbound × Nelem), less the thermal load Fth. K is the D cache and starts
+    ''' elements per node (Nbound × Nelem), less the applied load Fload. K is the D cache and starts
     ''' at 0.
     ''' </summary>
     Private Sub BForceCalc()
@@ -126,7 +127,7 @@ Public Class AnIsoHCal4
 
             [CStr] = Str$(IP)
             For I = 1 To AnIsoHCom.Ndim
-                Fa(I) = Fa(I) - Fth(AnIsoHCom.Ndim * (IP - 1) + I)
+                Fa(I) = Fa(I) - Fload(AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1) + I)
                 ' Directions that are not restrained are printed as 0.
                 If (Jdirect(J, I) = 0) Then Fa(I) = 0.0#
                 [CStr] = [CStr] & ",  " & Str$(Fa(I))
@@ -226,10 +227,10 @@ Public Class AnIsoHCal4
                         ' Spreads Tt through Bᵀ: node i's x, y and z equations receive Dx, Dy, Dz
                         ' times the matching component. NPrefer 0 marks a DOF fixed at zero.
                         For i = 1 To 20
-                            j = 3 * (AnIsoHCom.NNelem(IE, i) - 1)
-                            Fth(j + 1) = Fth(j + 1) + AnIsoHCom.Dx(i) * Tt(1)
-                            Fth(j + 2) = Fth(j + 2) + AnIsoHCom.Dy(i) * Tt(2)
-                            Fth(j + 3) = Fth(j + 3) + AnIsoHCom.Dz(i) * Tt(3)
+                            j = 3 * (AnIsoHCom.Kcomp(AnIsoHCom.NNelem(IE, i)) - 1)
+                            Fload(j + 1) = Fload(j + 1) + AnIsoHCom.Dx(i) * Tt(1)
+                            Fload(j + 2) = Fload(j + 2) + AnIsoHCom.Dy(i) * Tt(2)
+                            Fload(j + 3) = Fload(j + 3) + AnIsoHCom.Dz(i) * Tt(3)
                             j = 3 * (i - 1)
 
                             p = AnIsoHCom.NPrefer(j + 1)
@@ -631,6 +632,7 @@ Public Class AnIsoHCal4
                 K = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1)
                 For l = 1 To AnIsoHCom.Ndim
                     K1 = K + l
+                    Fload(K1) = Fload(K1) + AnIsoHCom.Shape(j) * AnIsoHCom.ForceA(I, l)
                     If (Lcomp(K1) > 0) Then
                         Tf(Lcomp(K1)) = Tf(Lcomp(K1)) + AnIsoHCom.Shape(j) * AnIsoHCom.ForceA(I, l)
                     End If
@@ -654,6 +656,7 @@ Public Class AnIsoHCal4
             K = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1)
             For J = 1 To AnIsoHCom.Ndim
                 K = K + 1
+                Fload(K) = AnIsoHCom.Force(I, J)
                 If (Lcomp(K) > 0) Then
                     Tf(Lcomp(K)) = AnIsoHCom.Force(I, J)
                 End If
@@ -757,10 +760,12 @@ Public Class AnIsoHCal4
                                     K = AnIsoHCom.NNelem(I, J)
                                     KS = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(K) - 1)
                                     Nrev2 = KS + N0x
+                                    Fload(Nrev2) = Fload(Nrev2) + Cff * Vwt * Rvx
                                     If (Lcomp(Nrev2) > 0) Then
                                         Tf(Lcomp(Nrev2)) = Tf(Lcomp(Nrev2)) + Cff * Vwt * Rvx
                                     End If
                                     Nrev2 = KS + N0y
+                                    Fload(Nrev2) = Fload(Nrev2) + Cff * Vwt * Rvy
                                     If (Lcomp(Nrev2) > 0) Then
                                         Tf(Lcomp(Nrev2)) = Tf(Lcomp(Nrev2)) + Cff * Vwt * Rvy
                                     End If
@@ -781,6 +786,7 @@ Public Class AnIsoHCal4
                     For Lj = 1 To 3
                         KS = KS + 1
                         Vf = Cff * AnIsoHCom.GravMulti(Lj)
+                        Fload(KS) = Fload(KS) + Vf
                         If (Lcomp(KS) > 0) Then
                             Tf(Lcomp(KS)) = Tf(Lcomp(KS)) + Vf
                         End If
@@ -888,6 +894,7 @@ Public Class AnIsoHCal4
                             Kd2 = AnIsoHCom.Ndim * (L - 1)
                             For Jcoor = 1 To 3
                                 Kd2 = Kd2 + 1
+                                Fload(Kd2) = Fload(Kd2) - Rvz * Rnorm(Jcoor)
                                 If (Lcomp(Kd2) > 0) Then
                                     Tf(Lcomp(Kd2)) = Tf(Lcomp(Kd2)) - Rvz * Rnorm(Jcoor)
                                 End If
@@ -1079,7 +1086,7 @@ Public Class AnIsoHCal4
         Next
         ' Example: 100 nodes × 3 = 300 DOFs with 12 zero fixes gives Neff 288.
         Neff = AnIsoHCom.Nall - K
-        ReDim Tf(Neff)
+        ReDim Tf(Neff), Fload(AnIsoHCom.Nall)
 
         ' Free DOFs get equations 1..Neff in increasing DOF index, so Lcomp grows with the index;
         ' zero-fixed DOFs keep 0. Nothing in this class writes Tf(0), so reading Tf(Lcomp(...))
@@ -1091,6 +1098,16 @@ Public Class AnIsoHCal4
                 Lcomp(I) = K
             End If
         Next
+
+        '##### ガウス積分点の設定 ####
+        AnIsoHCom.PosGaus(3) = 0.7745967
+        ' Three points per direction, 27 per element, matching Sgaus(27, …) and the 27 columns of
+        ' Tr.
+        AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
+        AnIsoHCom.PosGaus(2) = 0.0#
+        AnIsoHCom.WeightG(1) = 0.5555556
+        AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
+        AnIsoHCom.WeightG(2) = 0.8888889
         '#### 集中荷重の設定 ####
         If (AnIsoHCom.Nforce > 0) Then
             ' FLoadSet assigns rather than adds, so it has to run first on the fresh Tf. A later
@@ -1109,16 +1126,6 @@ Public Class AnIsoHCal4
         If (AnIsoHCom.KindGrav > 0 Or AnIsoHCom.KindRevF > 0) Then
             Call GLoadSet()
         End If
-
-        '##### ガウス積分点の設定 ####
-        AnIsoHCom.PosGaus(3) = 0.7745967
-        ' Three points per direction, 27 per element, matching Sgaus(27, …) and the 27 columns of
-        ' Tr.
-        AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
-        AnIsoHCom.PosGaus(2) = 0.0#
-        AnIsoHCom.WeightG(1) = 0.5555556
-        AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
-        AnIsoHCom.WeightG(2) = 0.8888889
 
     End Sub
     ''' <summary>
@@ -1148,7 +1155,6 @@ Public Class AnIsoHCal4
         J = 0
         System.Windows.Forms.Application.DoEvents()
         IT = 0
-        ReDim Fth(AnIsoHCom.Ndim * AnIsoHCom.Npoint)
         For I = 1 To AnIsoHCom.Nelem
             K = 0
             Call ElemMatrix(I, -1, J, mh, 0, 0, 0, K)

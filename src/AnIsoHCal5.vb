@@ -45,13 +45,14 @@ Public Class AnIsoHCal5
     Private Tr(20, 27) As Single
     Private VBfix() As Double, Vdirect(,) As Double
     ''' <summary>
-    ''' The thermal load of InitStrain at every node component, restrained ones included, indexed
-    ''' Ndim·(node − 1) + direction. BForceCalc takes it off K·u to give the reactions.
+    ''' Every applied load (nodal, coordinate, surface, body and the thermal load of InitStrain) at
+    ''' every node component, restrained ones included, indexed as Lcomp is. BForceCalc takes it off
+    ''' K·u to give the reactions.
     ''' </summary>
-    Private Fth() As Double
+    Private Fload() As Double
     ''' <summary>
     ''' The reaction at each constrained node is the sum, over every element touching it, of that
-    ''' node's rows of K_e·u_e, less the thermal load Fth. Directions not fixed print as 0.
+    ''' node's rows of K_e·u_e, less the applied load Fload. Directions not fixed print as 0.
     ''' </summary>
     Private Sub BForceCalc()
         Dim b1 As String
@@ -114,7 +115,7 @@ Public Class AnIsoHCal5
             Next ne
             b1 = Str(mfix)
             For j = 1 To AnIsoHCom.Ndim
-                Rbfo(j) = Rbfo(j) - Fth(AnIsoHCom.Ndim * (mfix - 1) + j)
+                Rbfo(j) = Rbfo(j) - Fload(AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(mfix) - 1) + j)
                 If Jdirect(k, j) = 0 Then Rbfo(j) = 0.0
                 b1 = b1 & ",  " & Str(Rbfo(j))
             Next j
@@ -194,10 +195,10 @@ Public Class AnIsoHCal5
                         ' D has no normal–shear coupling, so the thermal stress has no shear part
                         ' and only rows 1–3 of B contribute. Equation number 0 is skipped.
                         For idim = 1 To 20
-                            kd = 3 * (AnIsoHCom.NNelem(ie, idim) - 1)
-                            Fth(kd + 1) = Fth(kd + 1) + AnIsoHCom.Dx(idim) * spx(1)
-                            Fth(kd + 2) = Fth(kd + 2) + AnIsoHCom.Dy(idim) * spx(2)
-                            Fth(kd + 3) = Fth(kd + 3) + AnIsoHCom.Dz(idim) * spx(3)
+                            kd = 3 * (AnIsoHCom.Kcomp(AnIsoHCom.NNelem(ie, idim)) - 1)
+                            Fload(kd + 1) = Fload(kd + 1) + AnIsoHCom.Dx(idim) * spx(1)
+                            Fload(kd + 2) = Fload(kd + 2) + AnIsoHCom.Dy(idim) * spx(2)
+                            Fload(kd + 3) = Fload(kd + 3) + AnIsoHCom.Dz(idim) * spx(3)
                             kd = 3 * (idim - 1)
                             ncode = AnIsoHCom.NPrefer(kd + 1)
                             If ncode > 0 Then Tf(ncode) = Tf(ncode) + AnIsoHCom.Dx(idim) * spx(1)
@@ -533,6 +534,7 @@ Public Class AnIsoHCal5
                 For ii = 1 To AnIsoHCom.Ndim
                     '要素位置荷重を節点荷重に分配
                     nc = ncode + ii
+                    Fload(nc) = Fload(nc) + AnIsoHCom.Shape(i) * AnIsoHCom.ForceA(j, ii)
                     If Lcomp(nc) > 0 Then _
                     Tf(Lcomp(nc)) = Tf(Lcomp(nc)) _
                     + AnIsoHCom.Shape(i) * AnIsoHCom.ForceA(j, ii)
@@ -553,6 +555,7 @@ Public Class AnIsoHCal5
             ncode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(np) - 1)
             For i = 1 To AnIsoHCom.Ndim
                 ncode = ncode + 1
+                Fload(ncode) = AnIsoHCom.Force(j, i)
                 If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = AnIsoHCom.Force(j, i)
             Next i
         Next j
@@ -639,7 +642,9 @@ Public Class AnIsoHCal5
                                     trf = rmass2 * AnIsoHCom.Shape(i) : ip = AnIsoHCom.NNelem(ie, i)
                                     inode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(ip) - 1)
                                     ncode = inode + n1 : If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = Tf(Lcomp(ncode)) + trf * ome2 * rlb
+                                    Fload(ncode) = Fload(ncode) + trf * ome2 * rlb
                                     ncode = inode + n2 : If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = Tf(Lcomp(ncode)) + trf * ome2 * rlen
+                                    Fload(ncode) = Fload(ncode) + trf * ome2 * rlen
                                 Next i
                             End If
                         Next lg
@@ -657,6 +662,7 @@ Public Class AnIsoHCal5
                     inode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(ip) - 1)
                     For iw = 1 To 3
                         inode = inode + 1 : trf = trfv * AnIsoHCom.GravMulti(iw)
+                        Fload(inode) = Fload(inode) + trf
                         If Lcomp(inode) > 0 Then Tf(Lcomp(inode)) = Tf(Lcomp(inode)) + trf
                     Next iw
                 Next i
@@ -754,6 +760,7 @@ Public Class AnIsoHCal5
                             mf = AnIsoHCom.Ndim * (ncode - 1)
                             For j = 1 To 3
                                 mf = mf + 1
+                                Fload(mf) = Fload(mf) - trfx * Rbuf(j)
                                 ' A positive Pnorm acts against Rbuf.
                                 If Lcomp(mf) > 0 Then Tf(Lcomp(mf)) = Tf(Lcomp(mf)) - trfx * Rbuf(j)
                             Next j
@@ -909,7 +916,7 @@ Public Class AnIsoHCal5
         ' nc.
         nc = 0 : For j = 1 To NBvar : If VBfix(j) = 0.0 Then nc = nc + 1 : Lcomp(KBfix(j)) = 0
         Next j : Neff = AnIsoHCom.Nall - nc                  '拘束境界点での強制変位が０の場合拘束点を除く
-        ReDim Tf(Neff)
+        ReDim Tf(Neff), Fload(AnIsoHCom.Nall)
         n = 0
         ' Kept dofs become equations 1..Neff in dof order; removed ones keep Lcomp 0.
         For j = 1 To AnIsoHCom.Nall
@@ -917,17 +924,17 @@ Public Class AnIsoHCal5
                 n = n + 1 : Lcomp(j) = n
             End If
         Next j
+        '------------------------------------積分点位置、重み係数の割り当て
+        AnIsoHCom.PosGaus(3) = 0.7745967 : AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
+        AnIsoHCom.PosGaus(2) = 0.0
+        AnIsoHCom.WeightG(1) = 0.5555556 : AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
+        AnIsoHCom.WeightG(2) = 0.8888889
         ' FLoadSet assigns rather than adds, so it must run before the other load routines or it
         ' would overwrite their contributions.
         If AnIsoHCom.Nforce > 0 Then Call FLoadSet()
         If AnIsoHCom.NforceA > 0 Then Call FALoadSet()
         If AnIsoHCom.Nsurf > 0 Then Call HLoadSet()
         If AnIsoHCom.KindGrav > 0 Or AnIsoHCom.KindRevF > 0 Then Call GLoadSet()
-        '------------------------------------積分点位置、重み係数の割り当て
-        AnIsoHCom.PosGaus(3) = 0.7745967 : AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
-        AnIsoHCom.PosGaus(2) = 0.0
-        AnIsoHCom.WeightG(1) = 0.5555556 : AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
-        AnIsoHCom.WeightG(2) = 0.8888889
     End Sub
     ''' <summary>
     ''' Builds the skyline index. Column heights come from the lowest-coded node sharing an element
@@ -1034,7 +1041,6 @@ Public Class AnIsoHCal5
         ndef = 0
         Application.DoEvents()
         kp = 0
-        ReDim Fth(AnIsoHCom.Ndim * AnIsoHCom.Npoint)
         For ie = 1 To AnIsoHCom.Nelem
             ElemMatrix(ie, -1, ndef, mh)
             ' Messages are pumped every 100 elements to keep the window responsive.

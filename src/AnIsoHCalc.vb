@@ -6,6 +6,10 @@ Option Explicit On
 ''' AnIsoHCalB uses CalcDataIn and CalcShow for each file of a batch.
 ''' </summary>
 Public Class AnIsoHCalc
+    ''' <summary>
+    ''' The reason CalcDataIn gives when DataCheck found errors; DataCheck has shown them already.
+    ''' </summary>
+    Friend Const CheckError As String = "データにエラーがあります！"
 
     ''' <summary>
     ''' Loads Fm and its structure file as AnIsoHDat6.DfileIn does and checks the model. Returns ""
@@ -39,7 +43,7 @@ Public Class AnIsoHCalc
         ' The solvers' FALoadSet reads KdrawElem through AxisCheck.
         Call Elem3DPrep()
         Call DataCheck(0, num)
-        If num > 0 Then Return "データにエラーがあります！"
+        If num > 0 Then Return CheckError
         Return ""
     End Function
 
@@ -80,7 +84,7 @@ Public Class AnIsoHCalc
         Fy = TextBox2.Text
         Kstrx = CalcDataIn()
         If Kstrx <> "" Then
-            MsgBox(Kstrx, MsgBoxStyle.OkOnly, "データエラー")
+            If Kstrx <> CheckError Then MsgBox(Kstrx, MsgBoxStyle.OkOnly, "ファイルエラー")
             Exit Sub
         End If
         ' Post-processing finds Fm and Fy in the work file.

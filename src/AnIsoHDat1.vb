@@ -37,7 +37,7 @@ Public Class AnIsoHDat1
         End If
     End Sub
 
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.CheckedChanged, RadioButton2.CheckedChanged
+    Private Sub RadioButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.Click, RadioButton2.Click
         '温度設定方式（0:節点、1:材料）
         Dim k As Integer
 
@@ -45,6 +45,7 @@ Public Class AnIsoHDat1
         If k <> KindTemp Then
             KindTemp = k
             KdataChange = 1
+            Call ArraySet()
         End If
     End Sub
 

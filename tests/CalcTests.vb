@@ -85,4 +85,29 @@ Public Class CalcTests
                        Near(0.03, u(44)(1), 0.000001) : Near(0.02, u(44)(2), 0.000001)
                    End Sub, 300)
     End Sub
+
+    ''' <summary>
+    ''' tests/data/loads: the bar fixed at x = 0, heated by 100, with a load (0, 0, −100) at node 44,
+    ''' (0, 50, 0) at (20, 5, 10), a pressure of 2 on the face x = 30 (area 100), its weight 3000
+    ''' along −Z, rotation about X at 1 rev/s (ω²/g·∫y dV = ω²/g·∫z dV = 60.43) and a Z spring at
+    ''' node 40, whose constant the solvers take off the diagonal, so −1000 supports the node.
+    ''' </summary>
+    <Fact>
+    Public Sub ReactionsBalanceEveryKindOfLoadAndTheMethodsAgree()
+        TestUi.Run(Sub()
+                       Dim first As List(Of Double()) = Nothing
+                       For m = 0 To 3
+                           Dim f = RunCalc("tests/data/loadsH.dat", m)
+                           Dim re = Block(f, "＊＊ 拘束境界の節点反力 ＊＊")
+                           Dim w40 As Double = ByNode(Block(f, "＊＊ 変位の出力 ＊＊"))(40)(3)
+                           Near(200, re.Sum(Function(r) r(1)), 0.1)
+                           Near(-110.426, re.Sum(Function(r) r(2)), 0.1)
+                           Near(3039.57 + 1000 * w40, re.Sum(Function(r) r(3)), 0.1)
+                           If first Is Nothing Then first = re
+                           For i = 0 To re.Count - 1
+                               For c = 1 To 3 : Near(first(i)(c), re(i)(c), 0.5) : Next
+                           Next
+                       Next
+                   End Sub, 600)
+    End Sub
 End Class

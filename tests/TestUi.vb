@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs test code on one thread of its own, as the program's forms expect, and answers the message
 ''' boxes that the program shows, recording their texts. Nothing waits longer than the time given.
@@ -49,7 +51,14 @@ Friend Module TestUi
                 Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Boxes.Add(f.Text & ": " & CStr(fld.GetValue(f)))
                 f.DialogResult = Answer
-                Exit For
+                Exit Sub
+            End If
+        Next
+        For Each f As Form In Application.OpenForms
+            If f.GetType().FullName = "System.Windows.Forms.CommonDialog+DialogForm" Then
+                ' A file dialog keeps the name it was given. The click is posted, so that a box
+                ' it opens is answered by a later tick.
+                f.BeginInvoke(New MethodInvoker(AddressOf CType(f.AcceptButton, Button).PerformClick))
             End If
         Next
     End Sub

@@ -358,78 +358,78 @@ Partial Class HSt3Draw
         Me.GroupBox4.Text = "等高線図の応力"
         Me.GroupBox4.Visible = False
         'RadioButton4
-        Me.RadioButton4.AutoSize = True
         Me.RadioButton4.Location = New System.Drawing.Point(12, 18)
+        Me.RadioButton4.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton4.Name = "RadioButton4"
         Me.RadioButton4.TabIndex = 0
         Me.RadioButton4.Text = "なし"
         Me.RadioButton4.UseVisualStyleBackColor = True
         'RadioButton5
-        Me.RadioButton5.AutoSize = True
         Me.RadioButton5.Location = New System.Drawing.Point(12, 42)
+        Me.RadioButton5.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton5.Name = "RadioButton5"
         Me.RadioButton5.TabIndex = 1
         Me.RadioButton5.Text = "σx"
         Me.RadioButton5.UseVisualStyleBackColor = True
         'RadioButton6
-        Me.RadioButton6.AutoSize = True
         Me.RadioButton6.Location = New System.Drawing.Point(12, 66)
+        Me.RadioButton6.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton6.Name = "RadioButton6"
         Me.RadioButton6.TabIndex = 2
         Me.RadioButton6.Text = "σy"
         Me.RadioButton6.UseVisualStyleBackColor = True
         'RadioButton7
-        Me.RadioButton7.AutoSize = True
         Me.RadioButton7.Location = New System.Drawing.Point(12, 90)
+        Me.RadioButton7.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton7.Name = "RadioButton7"
         Me.RadioButton7.TabIndex = 3
         Me.RadioButton7.Text = "σz"
         Me.RadioButton7.UseVisualStyleBackColor = True
         'RadioButton8
-        Me.RadioButton8.AutoSize = True
         Me.RadioButton8.Location = New System.Drawing.Point(12, 114)
+        Me.RadioButton8.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton8.Name = "RadioButton8"
         Me.RadioButton8.TabIndex = 4
         Me.RadioButton8.Text = "τxy"
         Me.RadioButton8.UseVisualStyleBackColor = True
         'RadioButton9
-        Me.RadioButton9.AutoSize = True
         Me.RadioButton9.Location = New System.Drawing.Point(12, 138)
+        Me.RadioButton9.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton9.Name = "RadioButton9"
         Me.RadioButton9.TabIndex = 5
         Me.RadioButton9.Text = "τyz"
         Me.RadioButton9.UseVisualStyleBackColor = True
         'RadioButton10
-        Me.RadioButton10.AutoSize = True
-        Me.RadioButton10.Location = New System.Drawing.Point(82, 42)
+        Me.RadioButton10.Location = New System.Drawing.Point(80, 42)
+        Me.RadioButton10.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton10.Name = "RadioButton10"
         Me.RadioButton10.TabIndex = 6
         Me.RadioButton10.Text = "τzx"
         Me.RadioButton10.UseVisualStyleBackColor = True
         'RadioButton11
-        Me.RadioButton11.AutoSize = True
-        Me.RadioButton11.Location = New System.Drawing.Point(82, 66)
+        Me.RadioButton11.Location = New System.Drawing.Point(80, 66)
+        Me.RadioButton11.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton11.Name = "RadioButton11"
         Me.RadioButton11.TabIndex = 7
         Me.RadioButton11.Text = "σmax"
         Me.RadioButton11.UseVisualStyleBackColor = True
         'RadioButton12
-        Me.RadioButton12.AutoSize = True
-        Me.RadioButton12.Location = New System.Drawing.Point(82, 90)
+        Me.RadioButton12.Location = New System.Drawing.Point(80, 90)
+        Me.RadioButton12.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton12.Name = "RadioButton12"
         Me.RadioButton12.TabIndex = 8
         Me.RadioButton12.Text = "σmin"
         Me.RadioButton12.UseVisualStyleBackColor = True
         'RadioButton13
-        Me.RadioButton13.AutoSize = True
-        Me.RadioButton13.Location = New System.Drawing.Point(82, 114)
+        Me.RadioButton13.Location = New System.Drawing.Point(80, 114)
+        Me.RadioButton13.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton13.Name = "RadioButton13"
         Me.RadioButton13.TabIndex = 9
         Me.RadioButton13.Text = "τmax"
         Me.RadioButton13.UseVisualStyleBackColor = True
         'RadioButton14
-        Me.RadioButton14.AutoSize = True
-        Me.RadioButton14.Location = New System.Drawing.Point(82, 138)
+        Me.RadioButton14.Location = New System.Drawing.Point(80, 138)
+        Me.RadioButton14.Size = New System.Drawing.Size(64, 20)
         Me.RadioButton14.Name = "RadioButton14"
         Me.RadioButton14.TabIndex = 10
         Me.RadioButton14.Text = "σmises"

@@ -68,12 +68,7 @@ Public Class DrawTests
                        For i = 1 To Npoint : Temp(i) = TempInit(i) : Next
                        Fy = IO.Path.Combine(DirOpen, "still.rep")
                        AnIsoHCalc.CalcShow(3)
-                       KindPost = 2
-                       Dim post As New AnIsoHPost
-                       post.Show()
-                       post.TextBox1.Text = "examples/barH.dat"
-                       post.TextBox2.Text = Fy
-                       post.Button1.PerformClick()
+                       PostTests.Post(2, "examples/barH.dat", Fy)
                        Dim w As FEM3Pos6 = Application.OpenForms.OfType(Of FEM3Pos6)().Single()
                        w.Close()
                    End Sub)
@@ -93,12 +88,7 @@ Public Class DrawTests
                        Assert.Equal(7.0!, Tfd(32, 1))
                        Assert.Equal(0.0!, Tfd(1, 2))
 
-                       KindPost = 1
-                       Dim post As New AnIsoHPost
-                       post.Show()
-                       post.TextBox1.Text = "examples/twoH.dat"
-                       post.TextBox2.Text = Fy
-                       post.Button1.PerformClick()
+                       PostTests.Post(1, "examples/twoH.dat", Fy)
                        Dim w As HSt3Pos1 = Application.OpenForms.OfType(Of HSt3Pos1)().Single()
                        Assert.Equal(1, Kvalue)
                        Assert.InRange(VdispMin, -133.34, -133.32)

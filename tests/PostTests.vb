@@ -23,8 +23,8 @@ Public Class PostTests
                    End Sub, 300)
     End Sub
 
-    ''' <summary>Runs a post-processing job of AnIsoHPost (KindPost 3 or 4) on a result file.</summary>
-    Private Shared Sub Post(ByVal kind As Integer, ByVal fdat As String, ByVal frep As String)
+    ''' <summary>Runs a post-processing job of AnIsoHPost (KindPost 1 to 4) on a result file.</summary>
+    Friend Shared Sub Post(ByVal kind As Integer, ByVal fdat As String, ByVal frep As String)
         KindPost = kind
         Dim post As New AnIsoHPost
         post.Show()

@@ -2263,14 +2263,14 @@ Module AnIsoHCom
     End Sub
 
     ''' <summary>
-    ''' Returns fxx up to, but not including, its first dot, so a dot in a folder name also ends the
-    ''' result. With no dot, the whole string is returned.
+    ''' Returns fxx without the extension of the file's own name, that is up to, but not including,
+    ''' its last dot after the last \ or /. With no such dot, the whole string is returned.
     ''' </summary>
     Public Sub FileName(ByVal fxx As String, ByRef fxb As String)
         Dim i As Integer
 
-        i = InStr(fxx, ".")
-        If i > 0 Then
+        i = InStrRev(fxx, ".")
+        If i > InStrRev(fxx, "\") And i > InStrRev(fxx, "/") Then
             fxb = Left(fxx, i - 1)
         Else
             fxb = fxx

@@ -110,4 +110,15 @@ Public Class CalcTests
                        Next
                    End Sub, 600)
     End Sub
+
+    <Fact>
+    Public Sub ResultNameOfferedIsBesideADataFileInAFolderWithADot()
+        TestUi.Run(Sub()
+                       Fm = IO.Path.Combine(DirOpen, "run.2", "barH.dat") : Fy = ""
+                       Dim calc As New AnIsoHCalc
+                       calc.Show()
+                       Assert.Equal(IO.Path.Combine(DirOpen, "run.2", "barH.rep"), calc.TextBox2.Text)
+                       calc.Close()
+                   End Sub)
+    End Sub
 End Class

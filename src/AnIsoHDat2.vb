@@ -111,9 +111,9 @@ Public Class AnIsoHDat2
             MsgBox("クリップボードのデータ形式が違います！", , "データエラー")
             Exit Sub
         End If
-        ' Line feeds are removed and rows are split on CR, so both CRLF and CR-only text work. A
-        ' copied grid ends with a newline, which leaves one empty last item that is dropped below.
-        spill = Clipboard.GetText().Replace(ChrW(10), "").Split(deli1)
+        ' CR LF, CR alone and LF alone each end a row. A copied grid ends with a newline, which
+        ' leaves one empty last item that is dropped below.
+        spill = Clipboard.GetText().Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).Split(deli1)
 
         mcnt = spill.Length
         If spill(mcnt - 1) = "" Then

@@ -71,4 +71,24 @@ Public Class DataTests
                    End Sub)
     End Sub
 
+    <Fact>
+    Public Sub PasteOfLineFeedRowsGivesEachNodeItsValueAndCancelBringsThemBack()
+        TestUi.Run(Sub()
+                       LoadData("examples/barH.dat")
+                       Dim f As New AnIsoHDat2
+                       f.Show()
+                       f.Button1.PerformClick()
+                       f.Button1.PerformClick()
+                       Clipboard.SetText("20" & vbLf & "30" & vbLf)
+                       f.DataGrid1.CurrentCell = f.DataGrid1.Item(1, 0)
+                       f.Button6.PerformClick()
+                       Assert.Equal(20.0!, Temp(1))
+                       Assert.Equal(30.0!, Temp(2))
+                       f.Button7.PerformClick()
+                       Assert.Equal(100.0!, Temp(1))
+                       Assert.Equal(100.0!, Temp(2))
+                       f.Close()
+                   End Sub)
+    End Sub
+
 End Class

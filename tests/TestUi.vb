@@ -81,13 +81,9 @@ Friend Module TestUi
         Answer = DialogResult.Yes
     End Sub
 
-    ''' <summary>Loads a data file and its structure file with the program's own readers.</summary>
+    ''' <summary>Loads and checks a data file and its structure file as 解析計算の実行 does.</summary>
     Friend Sub LoadData(ByVal fdat As String)
-        Dim t As String = ""
         Fm = fdat
-        DfileInputU(Fm, 0)
-        AnIsoFEMFileU(Fstruct, t)
-        DfileInputU(Fm, 1)
-        Elem3DPrep()
+        Assert.Equal("", AnIsoHCalc.CalcDataIn())
     End Sub
 End Module

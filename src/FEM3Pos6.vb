@@ -876,7 +876,6 @@ Public Class FEM3Pos6
     End Sub
 
     Private Sub PictureBox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
-        Dim temp As Integer
         ''''''             マウスドラッグによる矩形のマーキング描画  ''''''''''''''''''''
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
             If KeyShift > 0 Then

@@ -732,6 +732,7 @@ labelS:
             If ie = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", , "データエラー")
                 Me.Close()
+                Exit Sub
             End If
             For ip = 1 To nv
                 kp = NNelem(ie, ip)
@@ -1881,7 +1882,7 @@ labelS:
                                 For jx = j + 1 To 3
                                     ' Within one node, only entries with the higher component,
                                     ' hence the higher row, are stored.
-                                    kt = ke + jx - 1
+                                    kt = ke + jx - j
                                     kl = Lcomp(kt)
                                     If kl > 0 Then
                                         Call StoreIndex(kl, jk, kt)
@@ -1905,7 +1906,7 @@ labelS:
                                     kt = ke1 + jx
                                     kl = Lcomp(kt)
                                     If kl > 0 Then
-                                        Call StoreIndex(jk, kl, kt)
+                                        Call StoreIndex(kl, jk, kt)
                                         Tk(kt) = Tk(kt) + cn1(j) * rcos(jx)
                                     End If
                                 Next
@@ -2276,6 +2277,8 @@ labelS:
         g.Clear(Color.White)
         g.DrawString(str1, fu, b, 1, 1)
         Call InitialSet1()
+        ' A data error found by InitialSet1 has closed the form; the run stops there.
+        If IsDisposed Then SwK.Close() : Exit Sub
 
         Application.DoEvents()
         Call BandWidth(mb)

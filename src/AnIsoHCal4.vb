@@ -625,6 +625,7 @@ Public Class AnIsoHCal4
             If (Jelem = 0) Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", , "データエラー")
                 Me.Close()
+                Exit Sub
             End If
 
             For j = 1 To Ndm
@@ -1942,7 +1943,7 @@ Public Class AnIsoHCal4
                                     J0 = m2 + J2
                                     J0 = Lcomp(J0)
                                     If (J0 > 0) Then
-                                        Tk(J0, tn - J0 + 1) = Tk(J0, tn - J0 + 1) + (Fv(J1) * VM(J2))
+                                        Tk(tn, J0 - tn + 1) = Tk(tn, J0 - tn + 1) + (Fv(J1) * VM(J2))
                                     End If
                                 Next
                             End If
@@ -2394,6 +2395,8 @@ Public Class AnIsoHCal4
         ReDim Ua(Lband)
         ' Must come before ResFile2, which writes NDmatrix and NxF, and before any use of Tk.
         Call MemorySet(Lband)        'メモリー不足の処理
+        ' A data or memory error found above has closed the form; the run stops there.
+        If IsDisposed Then SwK.Close() : Exit Sub
 
         Call ResFile2(Lband)         'ＦＥＭ書き込み
         '#### 初期応力による外力の計算 ####

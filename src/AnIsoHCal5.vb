@@ -526,6 +526,7 @@ Public Class AnIsoHCal5
             If ie = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", MsgBoxStyle.OkOnly, "データエラー")
                 Me.Close()
+                Exit Sub
             End If
             '主要節点に荷重(1,Ndim)を加える
             For i = 1 To n1
@@ -1623,6 +1624,8 @@ Public Class AnIsoHCal5
         X = Nothing : Y = Nothing : Z = Nothing
         Application.DoEvents()
         Call InitialSet1()
+        ' A data error found by InitialSet1 has closed the form; the run stops there.
+        If IsDisposed Then SwK.Close() : Exit Sub
         Call InitialSet2(mb)
         Call ResFile2(mb)
         ' Thermal loads go into Tf only after InitialSet1, because they need Lcomp and NPrefer.

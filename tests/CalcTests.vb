@@ -111,6 +111,55 @@ Public Class CalcTests
                    End Sub, 600)
     End Sub
 
+    ''' <summary>
+    ''' A copy of the data file fdat and of its structure file fcsv in the work folder, named
+    ''' nameH.dat and name.csv, the structure changed by edit; returns the copy's data file.
+    ''' </summary>
+    Private Shared Function Altered(ByVal fdat As String, ByVal fcsv As String, ByVal name As String, ByVal edit As Func(Of String, String)) As String
+        Dim f As String = IO.Path.Combine(DirOpen, name & "H.dat")
+        Dim c As String = IO.Path.Combine(DirOpen, name & ".csv")
+        IO.File.WriteAllText(c, edit(IO.File.ReadAllText(fcsv)))
+        IO.File.WriteAllText(f, IO.File.ReadAllText(fdat).Replace(fcsv, c))
+        Return f
+    End Function
+
+    ''' <summary>
+    ''' The free bar with a stiff axial spring from node 44 (30, 10, 10) to node 25 (20, 0, 0): the
+    ''' second node has the lower number and the direction has x, y and z parts. The spring holds
+    ''' the two nodes closer than free expansion would, and every method gives the same answer.
+    ''' </summary>
+    <Fact>
+    Public Sub ASpringBetweenTwoNodesActsAlikeInEachMethod()
+        TestUi.Run(Sub()
+                       Dim f = Altered("examples/barfreeH.dat", "examples/barfree.csv", "spring", Function(s) s.Replace("バネ数,0", "バネ数,1") _
+                           & "節点バネ支持" & vbCrLf & "節点バネ支持(節点番号,節点番号2,X方向,Y方向,Z方向)" & vbCrLf _
+                           & "1,44,25,-100000.0,0.0,0,0,0,0" & vbCrLf)
+                       Dim first As Dictionary(Of Integer, Double()) = Nothing
+                       For m = 0 To 3
+                           Dim u = ByNode(Block(RunCalc(f, m), "＊＊ 変位の出力 ＊＊"))
+                           ' Free, node 44 would move (0.01, 0.02, 0.03) from node 25.
+                           Assert.InRange(u(44)(1) - u(25)(1), 0.0, 0.009)
+                           If first Is Nothing Then first = u
+                           For Each n In u.Keys
+                               For c = 1 To 3 : Near(first(n)(c), u(n)(c), 0.00001) : Next
+                           Next
+                       Next
+                   End Sub, 300)
+    End Sub
+
+    <Fact>
+    Public Sub ACoordinateLoadOutsideTheStructureStopsTheRunWithItsMessage()
+        TestUi.Run(Sub()
+                       Dim f = Altered("tests/data/loadsH.dat", "tests/data/loads.csv", "outside", Function(s) s.Replace("1,20.0,5.0,10.0,", "1,20.0,5.0,50.0,"))
+                       For m = 0 To 3
+                           Kfinish = 0
+                           RunCalc(f, m)
+                           Assert.Contains("データエラー: 座標位置荷重の座標が構造外にあります！", Boxes)
+                           Assert.Equal(0, Kfinish)
+                       Next
+                   End Sub, 300)
+    End Sub
+
     <Fact>
     Public Sub ResultNameOfferedIsBesideADataFileInAFolderWithADot()
         TestUi.Run(Sub()

@@ -7,6 +7,8 @@
 Friend Module TestUi
     Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private UiThread As System.Threading.Thread
+    ''' <summary>An exception in a form's event, which Mono hands to Application.ThreadException.</summary>
+    Private Thrown As Exception
 
     ''' <summary>The texts (caption, then message) of the boxes answered during the last Run.</summary>
     Friend Boxes As New List(Of String)
@@ -23,6 +25,7 @@ Friend Module TestUi
             UiThread.IsBackground = True
             UiThread.SetApartmentState(System.Threading.ApartmentState.STA)
             UiThread.Start()
+            Work.Add(Sub() AddHandler Application.ThreadException, Sub(s, e) Thrown = e.Exception)
         End If
         Dim failure As Exception = Nothing
         Dim done As New System.Threading.ManualResetEventSlim(False)
@@ -31,12 +34,14 @@ Friend Module TestUi
                      Dim tm As New Timer With {.Interval = 100}
                      AddHandler tm.Tick, AddressOf CloseBoxes
                      tm.Start()
+                     Thrown = Nothing
                      Try
                          Setup()
                          act()
                      Catch ex As Exception
                          failure = ex
                      End Try
+                     If failure Is Nothing Then failure = Thrown
                      tm.Stop()
                      tm.Dispose()
                      done.Set()

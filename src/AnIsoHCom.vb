@@ -696,6 +696,8 @@ Module AnIsoHCom
 
         Do
             s = fs.ReadLine()
+            ' A file without the marker, such as a wrong or truncated one, cannot be read.
+            If s Is Nothing Then fs.Close() : Throw New System.IO.EndOfStreamException(fxx)
         Loop While s <> "＊＊ 変位の出力 ＊＊"
 
         s = fs.ReadLine()
@@ -728,6 +730,7 @@ Module AnIsoHCom
         For m = 1 To Nmat
             Do
                 s = fs.ReadLine()
+                If s Is Nothing Then fs.Close() : Throw New System.IO.EndOfStreamException(fxx)
             Loop While s <> "＊＊ 節点応力の出力 ＊＊"
             s = fs.ReadLine()
             Do
@@ -1104,22 +1107,20 @@ Module AnIsoHCom
             For j = 1 To 3
                 diff1 = EJoung(i, j)
                 If diff1 <= 0 Then
-                    If j <> 2 Then
-                        If j = 1 Then
-                            kch = " Ｅxが"
-                        ElseIf j = 2 Then
-                            kch = " Ｅyが"
-                        Else
-                            kch = " Ｅzが"
-                        End If
-                        num = num + 1
-                        tx = "Error" & LTrim(Str(num))
-                        tx = tx & "  材料番号" & Str(i) & "で"
-                        astr(num) = tx & kch & Str(diff1) & ch2
-                        If num = 10 Then
-                            ErrorDisp(1, num, astr)
-                            Exit Sub
-                        End If
+                    If j = 1 Then
+                        kch = " Ｅxが"
+                    ElseIf j = 2 Then
+                        kch = " Ｅyが"
+                    Else
+                        kch = " Ｅzが"
+                    End If
+                    num = num + 1
+                    tx = "Error" & LTrim(Str(num))
+                    tx = tx & "  材料番号" & Str(i) & "で"
+                    astr(num) = tx & kch & Str(diff1) & ch2
+                    If num = 10 Then
+                        ErrorDisp(1, num, astr)
+                        Exit Sub
                     End If
                 End If
             Next

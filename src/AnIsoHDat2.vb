@@ -60,6 +60,8 @@ Public Class AnIsoHDat2
         Dim nx As Integer = 0
         Dim mx As Integer = 0
 
+        ' Before the first paste there is nothing to restore.
+        If DataBuf Is Nothing Then Exit Sub
         ' Undo is only valid in the stage whose grid was captured, because DataBuf's shape depends
         ' on the stage.
         If KStage <> KStageP Then
@@ -340,10 +342,12 @@ Public Class AnIsoHDat2
         Next i
         ss = st.ReadLine
         spill = ss.Split(","c)
+        ' Every search below stops at the end of the file (ss Nothing) when the block asked for
+        ' is not in it.
         If CInt(spill(1)) = 0 Then
             Do
                 ss = st.ReadLine
-            Loop Until ss = "＜節点番号、温度＞"
+            Loop Until ss = "＜節点番号、温度＞" Or ss Is Nothing
         Else
             ' Markers are counted from 0. With itime = 2, reading stops at the third "＜節点番号、温度＞"
             ' line.
@@ -351,6 +355,7 @@ Public Class AnIsoHDat2
                 kcnt = 0
                 Do
                     ss = st.ReadLine
+                    If ss Is Nothing Then Exit Do
                     If ss = "＜節点番号、温度＞" Then
                         If kcnt = itime Then
                             Exit Do
@@ -364,10 +369,11 @@ Public Class AnIsoHDat2
                 If icycle = 0 Then
                     Do
                         ss = st.ReadLine
-                    Loop Until ss = "＜節点番号、温度＞"
+                    Loop Until ss = "＜節点番号、温度＞" Or ss Is Nothing
                 Else
                     Do
                         ss = st.ReadLine
+                        If ss Is Nothing Then Exit Do
                         spill = ss.Split(","c)
                         If spill(0) = "＜サイクル番号、ステップ番号、時間＞" Then
                             icl = spill(1)
@@ -382,6 +388,11 @@ Public Class AnIsoHDat2
                     ss = st.ReadLine
                 End If
             End If
+        End If
+        If ss Is Nothing Then
+            st.Close()
+            MsgBox("指定の温度データはファイルにありません！", , "データエラー")
+            Exit Sub
         End If
 
         Select Case KStage

@@ -40,6 +40,7 @@ Public Class AnIsoHDat6
             KfileOK = 0
             MsgBox("入力データファイルを読み込めません！", , "ファイルエラー")
             Me.Close()
+            Exit Sub
         End If
         If System.IO.File.Exists(Fstruct) Then 'Ver0.07.34 変更
             Ie = 0
@@ -52,6 +53,7 @@ Public Class AnIsoHDat6
                 KfileOK = 0
                 MsgBox("AnIsoFEM構造ファイルを読み込めません！", , "ファイルエラー")
                 Me.Close()
+                Exit Sub
             End If
             Ie = 0
             Try
@@ -135,6 +137,9 @@ Public Class AnIsoHDat6
 
                 ''*** ANISOHデータファイル入力 ***
                 Call DfileIn()
+                ' DfileIn clears KfileOK when the data could not be loaded; such a file goes
+                ' neither into the recent list nor into the work file.
+                If KfileOK = 0 Then Me.Close() : Exit Sub
             Else
 
                 ''*** ANISOHデータファイル出力 ***

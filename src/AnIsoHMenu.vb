@@ -25,6 +25,10 @@ Public Class AnIsoHMenu
     'AnIsoHMenu.vb：AnIsoHeatSt主メニュー画面
     '
     Private Sub UFileAOpen(ByVal i As Integer)
+        ' As データファイル読み込み does, unsaved changes are confirmed first.
+        Dim ReturnCode As Integer
+        Call DataStoreCheck(ReturnCode)
+        If ReturnCode = 7 Then Exit Sub
         ' Fm is set to the chosen recent file and InOut to 0 before the load form is shown, so
         ' that form reads this file.
         Fm = UFileA(i)

@@ -363,7 +363,12 @@ Public Class AnIsoHPost
             ReDim Znew(Npoint)
 
             Elem3DPrep() '温度計算に必要な要素情報の準備
-            CfileDispU(Fy, Tdisp)
+            Try
+                CfileDispU(Fy, Tdisp)
+            Catch ex As Exception
+                MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー")
+                Exit Sub
+            End Try
 
         End If
         ' 解析結果の読み込み

@@ -77,6 +77,9 @@ Public Class DataTests
                        LoadData("examples/barH.dat")
                        Dim f As New AnIsoHDat2
                        f.Show()
+                       ' 取り消し before any paste leaves the data as it is.
+                       f.Button7.PerformClick()
+                       Assert.Equal(0.00001!, Alpha(1, 1))
                        f.Button1.PerformClick()
                        f.Button1.PerformClick()
                        Clipboard.SetText("20" & vbLf & "30" & vbLf)
@@ -88,6 +91,63 @@ Public Class DataTests
                        Assert.Equal(100.0!, Temp(1))
                        Assert.Equal(100.0!, Temp(2))
                        f.Close()
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AHeatResultImportReportsATimeMeshOrCycleThatIsNotInTheFile()
+        TestUi.Run(Sub()
+                       LoadData("examples/barH.dat")
+                       Dim cycles As String = IO.Path.Combine(DirOpen, "barHeatC.rep")
+                       IO.File.WriteAllText(cycles, IO.File.ReadAllText("examples/barHeatT.rep").Replace("計算打切り時間,30.0,時間メッシュ数,3", _
+                           "サイクル数,3,出力サイクル間隔,1" & vbCrLf & "ステップ数,1"))
+                       Dim f As New AnIsoHDat2
+                       f.Show()
+                       f.Button1.PerformClick()
+                       ' Time mesh −1; cycle −1 and step −1.
+                       For Each c In {New String() {IO.Path.GetFullPath("examples/barHeatT.rep"), "-1"}, New String() {cycles, "-1", "-1"}}
+                           f.OpenFileDialog1.FileName = c(0)
+                           For k = 1 To c.Length - 1 : TestUi.Inputs.Enqueue(c(k)) : Next
+                           f.Button4.PerformClick()
+                           Assert.Equal("データエラー: 指定の温度データはファイルにありません！", Boxes.Last())
+                           Assert.Equal(0.0!, TempInit(1))
+                       Next
+                       f.Close()
+                   End Sub, 30)
+    End Sub
+
+    <Fact>
+    Public Sub ARecentFileAsksFirstWhenTheDataHasChanged()
+        TestUi.Run(Sub()
+                       LoadData("examples/barH.dat")
+                       KdataChange = 1
+                       UFileA(1) = IO.Path.GetFullPath("examples/twoH.dat")
+                       Dim menu As New AnIsoHMenu
+                       TestUi.Answer = DialogResult.No
+                       menu.UseFileA1.PerformClick()
+                       Assert.Equal({"データ変更の警告: examples/barH.datファイルが変更されていますが、保存なしでよいですか？"}, Boxes)
+                       Assert.Equal(3, Nelem)
+                       TestUi.Answer = DialogResult.Yes
+                       menu.UseFileA1.PerformClick()
+                       Assert.Equal(2, Nelem)
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ADataOrStructureFileThatCannotBeReadIsReportedOnce()
+        TestUi.Run(Sub()
+                       LoadData("examples/barH.dat")
+                       Dim empty As String = IO.Path.Combine(DirOpen, "empty.csv")
+                       IO.File.WriteAllText(empty, "")
+                       For Each c In {New String() {"brokenH.dat", "プログラム名,AnIsoHeatSt", "入力データファイル"}, _
+                                      New String() {"emptyH.dat", IO.File.ReadAllText("examples/twoH.dat").Replace("examples/two.csv", empty), "AnIsoFEM構造ファイル"}}
+                           Fm = IO.Path.Combine(DirOpen, c(0)) : InOut = 0
+                           IO.File.WriteAllText(Fm, c(1))
+                           Dim dat As New AnIsoHDat6
+                           dat.Show()
+                           Assert.Equal({"ファイルエラー: " & c(2) & "を読み込めません！"}, Boxes)
+                           Boxes.Clear()
+                       Next
                    End Sub)
     End Sub
 

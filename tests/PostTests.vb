@@ -66,6 +66,17 @@ Public Class PostTests
     End Sub
 
     <Fact>
+    Public Sub AResultFileWithoutItsMarkersIsReported()
+        TestUi.Run(Sub()
+                       ' The data file itself stands for a wrong result file.
+                       For Each kind In {2}
+                           Post(kind, "examples/barH.dat", "examples/barH.dat")
+                           Assert.Equal("ファイルエラー: 結果データファイルを読み込めません！", Boxes.Last())
+                       Next
+                   End Sub, 30)
+    End Sub
+
+    <Fact>
     Public Sub KeyValuesAreTheFifteenLinesAfterTheMaximumMarker()
         TestUi.Run(Sub()
                        Dim frep As String = CalcTests.RunCalc("examples/twoH.dat", 2)

@@ -14,6 +14,8 @@ Friend Module TestUi
     Friend Boxes As New List(Of String)
     ''' <summary>The answer given to a Yes/No box during Run.</summary>
     Friend Answer As DialogResult = DialogResult.Yes
+    ''' <summary>The texts typed, in turn, into the InputBox prompts of Run.</summary>
+    Friend Inputs As New Queue(Of String)
 
     Friend Sub Run(ByVal act As Action, Optional ByVal seconds As Integer = 120)
         If UiThread Is Nothing Then
@@ -60,6 +62,12 @@ Friend Module TestUi
             End If
         Next
         For Each f As Form In Application.OpenForms
+            ' Mono's InputBox is a plain Form with a TextBox and an OK button.
+            If f.GetType() Is GetType(Form) AndAlso Inputs.Count > 0 Then
+                f.Controls.OfType(Of TextBox)().Single().Text = Inputs.Dequeue()
+                f.BeginInvoke(New MethodInvoker(AddressOf f.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick))
+                Exit Sub
+            End If
             If f.GetType().FullName = "System.Windows.Forms.CommonDialog+DialogForm" Then
                 ' A file dialog keeps the name it was given. The click is posted, so that a box
                 ' it opens is answered by a later tick.
@@ -84,6 +92,7 @@ Friend Module TestUi
         KdataBackup = 0
         KindBatch = 1
         Answer = DialogResult.Yes
+        Inputs.Clear()
     End Sub
 
     ''' <summary>Loads and checks a data file and its structure file as 解析計算の実行 does.</summary>

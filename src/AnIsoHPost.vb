@@ -25,9 +25,11 @@ Public Class AnIsoHPost
         Title = Fres.ReadLine
         CalcRes = Title
 
-        ' The file must contain this marker line, and everything before it is skipped.
+        ' The file must contain this marker line, and everything before it is skipped. A file
+        ' that ends without it is reported.
         Do While Key <> "＜最大値データ＞"
             Key = Fres.ReadLine  '最初の１行を読み込む
+            If Key Is Nothing Then Fres.Close() : MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー") : Exit Sub
         Loop
         CalcRes = CalcRes & Cr & Key
 
@@ -66,8 +68,10 @@ Public Class AnIsoHPost
         ' ----------------------------------------------
         ' 拘束境界の最大移動量を求める
         ' ----------------------------------------------
+        ' A file that ends before a marker line is reported.
         Do While Kindst <> "＊＊ 拘束境界の節点反力 ＊＊" '結果ファイルの先頭へ
             Kindst = Fres.ReadLine  '最初の１行
+            If Kindst Is Nothing Then Fres.Close() : MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー") : Exit Sub
         Loop
         Kindst = Fres.ReadLine  '単位	
         Nboundb = 0
@@ -86,6 +90,7 @@ Public Class AnIsoHPost
 
         Do While Kindst <> "＜最大値データ＞"
             Kindst = Fres.ReadLine  '最初の１行
+            If Kindst Is Nothing Then Fres.Close() : MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー") : Exit Sub
         Loop
         ' Skips the unit and translation lines so the loop starts at the first maximum row.
         Kindst = Fres.ReadLine  '単位

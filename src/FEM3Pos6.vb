@@ -479,9 +479,10 @@ Public Class FEM3Pos6
             Call PointDisp(gr, mpoint, 1, KmousePoint)
         End If
 
-        ' Views reached by Shift-drag rotation, by stepping back, or with a clicked node shown are
-        ' not recorded. Only fresh layouts enter the back-step history.
-        If KindRot = 0 And Kbackward = 0 And KmousePoint = 0 Then   '初期描画のデータ記録　未回転の時
+        ' Views reached by Shift-drag rotation or by stepping back are not recorded, nor is the
+        ' redraw that only puts up a clicked node's label (it sets Kbackward too). Every other
+        ' draw records its view, so a slot a caller opened is never left empty.
+        If KindRot = 0 And Kbackward = 0 Then   '初期描画のデータ記録　未回転の時
             '     再描画情報データ作成
             If Nstore > 8 Then
                 ' At most slots 0 to 8 exist, so a ninth saved view shifts every entry down by one
@@ -853,6 +854,8 @@ Public Class FEM3Pos6
             Case MouseButtons.Middle
                 If e.X > 0 And e.Y > 0 And e.X < PictureBox1.Width And e.Y < PictureBox1.Height Then
                     Xm0 = e.X : Ym0 = e.Y            ' モニター座標系座標i、j　　ドラッグスタート点　MouseDown
+                    ' A press without a drag pans by nothing on MouseUp.
+                    Xm1 = Xm0 : Ym1 = Ym0
                 End If
             Case MouseButtons.Right '  値を示す点の抽出
                 ' Node picking works only with hidden-surface processing on.
@@ -863,8 +866,10 @@ Public Class FEM3Pos6
                     Call MouseCalcS(rr, rxm, ry, rym)   'pictureBox上(rr,ry）に対応するモニター座標上の座標rxm,rymをセット()
                     Call MousePointSearch(kpoint, rxm, rym, Xscreen2, Yscreen2)
                     KmousePoint = kpoint
-
+                    ' The label alone is no new view (描画保存はなし).
+                    Kbackward = -1
                     Call ReDrawExe()
+                    Kbackward = 0
                 End If
         End Select
     End Sub

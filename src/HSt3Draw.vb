@@ -1518,6 +1518,8 @@ Partial Public Class HSt3Draw
             Case Is = Windows.Forms.MouseButtons.Middle
                 If e.X > 0 And e.Y > 0 AndAlso e.X < PictureBox1.Width And e.Y < PictureBox1.Height Then
                     Xm0 = e.X : Ym0 = e.Y
+                    ' A press without a drag pans by nothing on MouseUp.
+                    Xm1 = Xm0 : Ym1 = Ym0
                 End If
             Case Is = Windows.Forms.MouseButtons.Right
                 '要素系の選択、選択されたらその信号を出力

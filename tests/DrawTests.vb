@@ -1,8 +1,25 @@
 Public Class DrawTests
 
     Private Shared Function Field(ByVal f As Object, ByVal name As String) As Object
-        Return GetType(HSt3Draw).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+        Return f.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
     End Function
+
+    ''' <summary>Calls the window's handler (a mouse handler of PictureBox1, or Activated) as its event does.</summary>
+    Private Shared Sub Raise(ByVal f As Object, ByVal handler As String, Optional ByVal b As MouseButtons = MouseButtons.None, Optional ByVal x As Integer = 0, Optional ByVal y As Integer = 0)
+        Dim e As EventArgs = If(b = MouseButtons.None, EventArgs.Empty, New MouseEventArgs(b, 1, x, y, 0))
+        f.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, e})
+    End Sub
+
+    ''' <summary>A middle-button pan by (50, 30), then a middle click in place, which pans by nothing.</summary>
+    Private Shared Sub PanThenClick(ByVal f As Object)
+        Raise(f, "PictureBox1_MouseDown", MouseButtons.Middle, 100, 100)
+        Raise(f, "PictureBox1_MouseMove", MouseButtons.Middle, 150, 130)
+        Raise(f, "PictureBox1_MouseUp", MouseButtons.Middle, 150, 130)
+        Raise(f, "PictureBox1_MouseDown", MouseButtons.Middle, 200, 200)
+        Raise(f, "PictureBox1_MouseUp", MouseButtons.Middle, 200, 200)
+        Assert.Equal(50.0!, CSng(Field(f, "Xmove")))
+        Assert.Equal(30.0!, CSng(Field(f, "Ymove")))
+    End Sub
 
     ''' <summary>Shows a temperature choice of 構造の作画 (0 なし, 1 初期温度, 2 負荷温度) and 再描画.</summary>
     Private Shared Sub Iso(ByVal w As HSt3Draw, ByVal k As Integer)
@@ -18,6 +35,7 @@ Public Class DrawTests
                        Dim w As New HSt3Draw
                        w.Show()
                        Iso(w, 1) : Iso(w, 2)
+                       PanThenClick(w)
                        Assert.Equal(100.0!, CType(Field(w, "Tu"), Single())(5))
                        w.Button6.PerformClick()
                        Assert.Equal(0.0!, CType(Field(w, "Tu"), Single())(5))
@@ -70,6 +88,23 @@ Public Class DrawTests
                        AnIsoHCalc.CalcShow(3)
                        PostTests.Post(2, "examples/barH.dat", Fy)
                        Dim w As FEM3Pos6 = Application.OpenForms.OfType(Of FEM3Pos6)().Single()
+                       w.Close()
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DisplacementDrawingStepsBackToARecordedViewAfterViewsWithANodeLabel()
+        TestUi.Run(Sub()
+                       PostTests.Post(2, "examples/barH.dat", CalcTests.RunCalc("examples/barH.dat", 2))
+                       Dim w As FEM3Pos6 = Application.OpenForms.OfType(Of FEM3Pos6)().Single()
+                       PanThenClick(w)
+                       ' The state a right-click on node 44 leaves; each activation redraws.
+                       KmousePoint = 44
+                       For i = 1 To 10 : Raise(w, "FEM3Pos6_Activated") : Next
+                       w.Button6.PerformClick()
+                       Assert.Equal("3", w.TextBox1.Text)
+                       Assert.Equal("1", w.TextBox3.Text)
+                       KmousePoint = 0
                        w.Close()
                    End Sub)
     End Sub

@@ -69,7 +69,7 @@ Public Class PostTests
     Public Sub AResultFileWithoutItsMarkersIsReported()
         TestUi.Run(Sub()
                        ' The data file itself stands for a wrong result file.
-                       For Each kind In {2}
+                       For Each kind In {2, 3, 4}
                            Post(kind, "examples/barH.dat", "examples/barH.dat")
                            Assert.Equal("ファイルエラー: 結果データファイルを読み込めません！", Boxes.Last())
                        Next

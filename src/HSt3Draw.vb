@@ -406,7 +406,13 @@ Partial Public Class HSt3Draw
         If KindStress > 0 Then
             ' Tfd holds the stress column Kvalue; another choice reloads it from the result file.
             If KdispBound > 0 And KdispBound <> Kvalue Then
-                Call CfileStressU(Fy, KdispBound, Tfd)
+                Try
+                    Call CfileStressU(Fy, KdispBound, Tfd)
+                Catch ex As Exception
+                    ' A result file that ends early is reported, and the structure drawn alone.
+                    MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー")
+                    KdispBound = 0
+                End Try
                 Kvalue = KdispBound
             End If
             KmouseDchange = 0

@@ -73,6 +73,13 @@ Public Class PostTests
                            Post(kind, "examples/barH.dat", "examples/barH.dat")
                            Assert.Equal("ファイルエラー: 結果データファイルを読み込めません！", Boxes.Last())
                        Next
+                       ' A result that ends after the displacements reaches the contour map's stress reader.
+                       Dim lines() As String = IO.File.ReadAllLines(CalcTests.RunCalc("examples/barH.dat", 2))
+                       Dim cut As String = IO.Path.Combine(DirOpen, "cut.rep")
+                       IO.File.WriteAllLines(cut, lines.Take(Array.IndexOf(lines, "＊＊ 節点応力の出力 ＊＊")))
+                       Post(1, "examples/barH.dat", cut)
+                       Assert.Equal("ファイルエラー: 結果データファイルを読み込めません！", Boxes.Last())
+                       Application.OpenForms.OfType(Of HSt3Pos1)().Single().Close()
                    End Sub, 30)
     End Sub
 

@@ -58,9 +58,9 @@ Public Class AnIsoHCal4
         '--------------------------------------
         Dim I, J, K, IE, IP, JP As Integer
         Dim KP, KS, Ndm, Klocal, Kv As Integer
-        Dim Fa(AnIsoHCom.Ndim) As Single
-        Dim Fb As Single, Fc(AnIsoHCom.Nvar) As Single
-        Dim Td(AnIsoHCom.Nvar) As Single
+        Dim Fa(Ndim) As Single
+        Dim Fb As Single, Fc(Nvar) As Single
+        Dim Td(Nvar) As Single
         Dim [CStr] As String
 
         [CStr] = "＜節点番号、Ｆx、Ｆy、Ｆz＞"
@@ -68,20 +68,20 @@ Public Class AnIsoHCal4
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
         SwK.WriteLine([CStr])
 
-        If (AnIsoHCom.KindElem = 0) Then Ndm = 20
+        If (KindElem = 0) Then Ndm = 20
 
         K = 0
         For J = 1 To Nbound
 
-            For I = 1 To AnIsoHCom.Ndim
+            For I = 1 To Ndim
                 Fa(I) = 0
             Next
             IP = Nrest(J)
 
-            For IE = 1 To AnIsoHCom.Nelem
+            For IE = 1 To Nelem
                 JP = 0
                 For I = 1 To Ndm
-                    If (AnIsoHCom.NNelem(IE, I) = IP) Then
+                    If (NNelem(IE, I) = IP) Then
                         JP = I
                         Exit For
                     End If
@@ -89,9 +89,9 @@ Public Class AnIsoHCal4
                 If (JP > 0) Then
                     Kv = 0
                     For I = 1 To Ndm
-                        KP = AnIsoHCom.NNelem(IE, I)
-                        KS = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(KP) - 1)
-                        For Klocal = 1 To AnIsoHCom.Ndim
+                        KP = NNelem(IE, I)
+                        KS = Ndim * (Kcomp(KP) - 1)
+                        For Klocal = 1 To Ndim
                             Kv = Kv + 1
                             ' A zero-fixed DOF reads Tf(0), which stays 0.
                             Td(Kv) = Tf(Lcomp(KS + Klocal))
@@ -101,15 +101,15 @@ Public Class AnIsoHCal4
                     Call ElemMatrix2(IE, K, Td)
                     ' Ek holds only its upper triangle; mirroring gives the full symmetric matrix
                     ' for the product.
-                    For I = 2 To AnIsoHCom.Nvar
+                    For I = 2 To Nvar
                         For KP = 1 To I - 1
                             Ek(I, KP) = Ek(KP, I)
                         Next
                     Next
 
-                    For I = 1 To AnIsoHCom.Nvar
+                    For I = 1 To Nvar
                         Fb = 0.0#
-                        For KP = 1 To AnIsoHCom.Nvar
+                        For KP = 1 To Nvar
                             Fb = Fb + Ek(I, KP) * Td(KP)
                         Next
                         Fc(I) = Fb
@@ -117,8 +117,8 @@ Public Class AnIsoHCal4
 
                     ' Rows 3(JP − 1) + 1..3 of Ek u are the forces at the node's position JP in
                     ' this element.
-                    KP = AnIsoHCom.Ndim * (JP - 1)
-                    For I = 1 To AnIsoHCom.Ndim
+                    KP = Ndim * (JP - 1)
+                    For I = 1 To Ndim
                         KP = KP + 1
                         Fa(I) = Fa(I) + Fc(KP)
                     Next
@@ -126,8 +126,8 @@ Public Class AnIsoHCal4
             Next
 
             [CStr] = Str$(IP)
-            For I = 1 To AnIsoHCom.Ndim
-                Fa(I) = Fa(I) - Fload(AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1) + I)
+            For I = 1 To Ndim
+                Fa(I) = Fa(I) - Fload(Ndim * (Kcomp(IP) - 1) + I)
                 ' Directions that are not restrained are printed as 0.
                 If (Jdirect(J, I) = 0) Then Fa(I) = 0.0#
                 [CStr] = [CStr] & ",  " & Str$(Fa(I))
@@ -146,25 +146,25 @@ Public Class AnIsoHCal4
         '-----------------------
         Dim I, J, K, Ndm As Integer
 
-        If (AnIsoHCom.KindElem = 0) Then Ndm = 20
+        If (KindElem = 0) Then Ndm = 20
 
-        For I = 1 To AnIsoHCom.Nstress
-            For J = 1 To AnIsoHCom.Nvar
+        For I = 1 To Nstress
+            For J = 1 To Nvar
                 B(I, J) = 0.0#
             Next
         Next
         For I = 1 To Ndm
-            K = AnIsoHCom.Ndim * (I - 1)
+            K = Ndim * (I - 1)
 
-            B(1, K + 1) = AnIsoHCom.Dx(I)
-            B(2, K + 2) = AnIsoHCom.Dy(I)
-            B(3, K + 3) = AnIsoHCom.Dz(I)
-            B(4, K + 1) = AnIsoHCom.Dy(I)
-            B(4, K + 2) = AnIsoHCom.Dx(I)
-            B(5, K + 2) = AnIsoHCom.Dz(I)
-            B(5, K + 3) = AnIsoHCom.Dy(I)
-            B(6, K + 1) = AnIsoHCom.Dz(I)
-            B(6, K + 3) = AnIsoHCom.Dx(I)
+            B(1, K + 1) = Dx(I)
+            B(2, K + 2) = Dy(I)
+            B(3, K + 3) = Dz(I)
+            B(4, K + 1) = Dy(I)
+            B(4, K + 2) = Dx(I)
+            B(5, K + 2) = Dz(I)
+            B(5, K + 3) = Dy(I)
+            B(6, K + 1) = Dz(I)
+            B(6, K + 3) = Dx(I)
         Next
     End Sub
     ''' <summary>
@@ -182,40 +182,40 @@ Public Class AnIsoHCal4
         Dim Td() As Double = New Double(3) {}
         Dim Tt() As Double = New Double(3) {}
 
-        Jm = AnIsoHCom.NumMat(IE)
+        Jm = NumMat(IE)
         ip = 0
 
-        For i1 = 1 To AnIsoHCom.Ngaus   'ｘ方向の積分
-            sx = AnIsoHCom.PosGaus(i1)
-            For j1 = 1 To AnIsoHCom.Ngaus   'ｙ方向の積分
-                sy = AnIsoHCom.PosGaus(j1)
-                For k1 = 1 To AnIsoHCom.Ngaus   'ｚ方向の積分
+        For i1 = 1 To Ngaus   'ｘ方向の積分
+            sx = PosGaus(i1)
+            For j1 = 1 To Ngaus   'ｙ方向の積分
+                sy = PosGaus(j1)
+                For k1 = 1 To Ngaus   'ｚ方向の積分
                     ip = ip + 1
-                    sz = AnIsoHCom.PosGaus(k1)
+                    sz = PosGaus(k1)
 
-                    Call AnIsoHCom.ShapeFunc(1, sx, sy, sz)
+                    Call ShapeFunc(1, sx, sy, sz)
 
-                    Call AnIsoHCom.JacobElem(IE, istage, ip, dV)
+                    Call JacobElem(IE, istage, ip, dV)
 
-                    Hxyz = dV * AnIsoHCom.WeightG(i1) * AnIsoHCom.WeightG(j1) * AnIsoHCom.WeightG(k1)
+                    Hxyz = dV * WeightG(i1) * WeightG(j1) * WeightG(k1)
                     Call BMatrix()
 
                     If (istage < 0) Then
                         '------------------
                         '初期応力の計算の場合
                         '------------------
-                        If (AnIsoHCom.KindTemp = 0) Then      '絶対温度
+                        If (KindTemp = 0) Then      '絶対温度
                             ' KindTemp 0 uses per-Gauss-point temperatures; otherwise there is one
                             ' difference per material Jm.
-                            Sbf = AnIsoHCom.TempG(ip) - AnIsoHCom.TempIG(ip)
+                            Sbf = TempG(ip) - TempIG(ip)
                         Else     '標準下限温度
-                            Sbf = AnIsoHCom.Temp(Jm) - AnIsoHCom.TempInit(Jm)
+                            Sbf = Temp(Jm) - TempInit(Jm)
                         End If
 
                         ' Thermal strain enters only the three normal components, so only the
                         ' normal 3 × 3 block of D is used and shear gets no thermal term.
                         For j = 1 To 3
-                            Td(j) = AnIsoHCom.Alpha(Jm, j) * Sbf
+                            Td(j) = Alpha(Jm, j) * Sbf
                         Next
                         For i = 1 To 3
                             Tt(i) = 0.0#
@@ -227,30 +227,30 @@ Public Class AnIsoHCal4
                         ' Spreads Tt through Bᵀ: node i's x, y and z equations receive Dx, Dy, Dz
                         ' times the matching component. NPrefer 0 marks a DOF fixed at zero.
                         For i = 1 To 20
-                            j = 3 * (AnIsoHCom.Kcomp(AnIsoHCom.NNelem(IE, i)) - 1)
-                            Fload(j + 1) = Fload(j + 1) + AnIsoHCom.Dx(i) * Tt(1)
-                            Fload(j + 2) = Fload(j + 2) + AnIsoHCom.Dy(i) * Tt(2)
-                            Fload(j + 3) = Fload(j + 3) + AnIsoHCom.Dz(i) * Tt(3)
+                            j = 3 * (Kcomp(NNelem(IE, i)) - 1)
+                            Fload(j + 1) = Fload(j + 1) + Dx(i) * Tt(1)
+                            Fload(j + 2) = Fload(j + 2) + Dy(i) * Tt(2)
+                            Fload(j + 3) = Fload(j + 3) + Dz(i) * Tt(3)
                             j = 3 * (i - 1)
 
-                            p = AnIsoHCom.NPrefer(j + 1)
-                            If (p > 0) Then Tf(p) = Tf(p) + AnIsoHCom.Dx(i) * Tt(1)
+                            p = NPrefer(j + 1)
+                            If (p > 0) Then Tf(p) = Tf(p) + Dx(i) * Tt(1)
 
-                            p = AnIsoHCom.NPrefer(j + 2)
-                            If (p > 0) Then Tf(p) = Tf(p) + AnIsoHCom.Dy(i) * Tt(2)
+                            p = NPrefer(j + 2)
+                            If (p > 0) Then Tf(p) = Tf(p) + Dy(i) * Tt(2)
 
-                            p = AnIsoHCom.NPrefer(j + 3)
-                            If (p > 0) Then Tf(p) = Tf(p) + AnIsoHCom.Dz(i) * Tt(3)
+                            p = NPrefer(j + 3)
+                            If (p > 0) Then Tf(p) = Tf(p) + Dz(i) * Tt(3)
                         Next
                     Else
                         '-------------------------------------------------
                         '系数マトリクスの計算(istage=0)
                         'または、線形力の計算(istage>0)の場合
                         '-------------------------------------------------
-                        For l = 1 To AnIsoHCom.Nstress
-                            For i = 1 To AnIsoHCom.Nvar
+                        For l = 1 To Nstress
+                            For i = 1 To Nvar
                                 Db(l, i) = 0.0#
-                                For j = 1 To AnIsoHCom.Nstress
+                                For j = 1 To Nstress
                                     Sbf = D(l, j) * B(j, i)
                                     Db(l, i) = Db(l, i) + Sbf
                                 Next
@@ -260,7 +260,7 @@ Public Class AnIsoHCal4
                                 Sgaus(ip, l) = 0.0#
                                 mm = 0
                                 For j = 1 To 20
-                                    For k = 1 To AnIsoHCom.Ndim
+                                    For k = 1 To Ndim
                                         mm = mm + 1
                                         Sbf = Db(l, mm) * Eu(mm)
                                         Sgaus(ip, l) = Sgaus(ip, l) + Sbf
@@ -270,11 +270,11 @@ Public Class AnIsoHCal4
                         Next
 
                         If (istage = 0) Then
-                            For i = 1 To AnIsoHCom.Nvar
+                            For i = 1 To Nvar
                                 ' Only the upper triangle j ≥ i is formed; Store reads only that
                                 ' half and BForceCalc mirrors it.
-                                For j = i To AnIsoHCom.Nvar
-                                    For l = 1 To AnIsoHCom.Nstress
+                                For j = i To Nvar
+                                    For l = 1 To Nstress
                                         Sbf = B(l, i) * Db(l, j) * Hxyz
                                         Ek(i, j) = Ek(i, j) + Sbf
                                     Next
@@ -284,14 +284,14 @@ Public Class AnIsoHCal4
                             '-------------------------------------------------
                             '線形荷重の計算の場合
                             '-------------------------------------------------
-                            If (AnIsoHCom.KindTemp = 0) Then      '絶対温度
-                                Sbf = AnIsoHCom.TempG(ip) - AnIsoHCom.TempIG(ip)
+                            If (KindTemp = 0) Then      '絶対温度
+                                Sbf = TempG(ip) - TempIG(ip)
                             Else     '標準下限温度
-                                Sbf = AnIsoHCom.Temp(Jm) - AnIsoHCom.TempInit(Jm)
+                                Sbf = Temp(Jm) - TempInit(Jm)
                             End If
 
                             For j = 1 To 3
-                                Td(j) = AnIsoHCom.Alpha(Jm, j) * Sbf
+                                Td(j) = Alpha(Jm, j) * Sbf
                             Next
                             For i = 1 To 3
                                 Tt(i) = 0.0#
@@ -321,32 +321,32 @@ Public Class AnIsoHCal4
         Dim sx, sy, sz As Double
 
         Sp = 0
-        For i1 = 1 To AnIsoHCom.Ngaus
-            sx = AnIsoHCom.PosGaus(i1)
-            For j1 = 1 To AnIsoHCom.Ngaus
-                sy = AnIsoHCom.PosGaus(j1)
-                For k1 = 1 To AnIsoHCom.Ngaus
+        For i1 = 1 To Ngaus
+            sx = PosGaus(i1)
+            For j1 = 1 To Ngaus
+                sy = PosGaus(j1)
+                For k1 = 1 To Ngaus
                     Sp = Sp + 1
-                    sz = AnIsoHCom.PosGaus(k1)
+                    sz = PosGaus(k1)
 
-                    Call AnIsoHCom.ShapeFunc(1, sx, sy, sz)
+                    Call ShapeFunc(1, sx, sy, sz)
 
-                    Call AnIsoHCom.JacobElem(IE, 0, Sp, dV)
+                    Call JacobElem(IE, 0, Sp, dV)
 
-                    j = dV * AnIsoHCom.WeightG(i1) * AnIsoHCom.WeightG(j1) * AnIsoHCom.WeightG(k1)
+                    j = dV * WeightG(i1) * WeightG(j1) * WeightG(k1)
                     Call BMatrix()
 
-                    For jp = 1 To AnIsoHCom.Nstress
-                        For i = 1 To AnIsoHCom.Nvar
+                    For jp = 1 To Nstress
+                        For i = 1 To Nvar
                             Db(jp, i) = 0.0#
-                            For jp1 = 1 To AnIsoHCom.Nstress
+                            For jp1 = 1 To Nstress
                                 Db(jp, i) = Db(jp, i) + D(jp, jp1) * B(jp1, i)
                             Next
                         Next
                     Next
-                    For i = 1 To AnIsoHCom.Nvar
-                        For jp = i To AnIsoHCom.Nvar
-                            For jp1 = 1 To AnIsoHCom.Nstress
+                    For i = 1 To Nvar
+                        For jp = i To Nvar
+                            For jp1 = 1 To Nstress
                                 Ek(i, jp) = Ek(i, jp) + B(jp1, i) * Db(jp1, jp) * j
                             Next
                         Next
@@ -374,16 +374,16 @@ Public Class AnIsoHCal4
         Dim r1 As Double
         Dim rf, rn, rm As Double
 
-        If (AnIsoHCom.KindElem = 0) Then NM = 20
+        If (KindElem = 0) Then NM = 20
 
-        Nmat = AnIsoHCom.NumMat(IE)
+        Nmat = NumMat(IE)
         '----------------------
         '材料が異なる場合
         '----------------------
         If (Nmat <> kb) Then
 
-            For i = 1 To AnIsoHCom.Nstress
-                For j = 1 To AnIsoHCom.Nstress
+            For i = 1 To Nstress
+                For j = 1 To Nstress
                     D(i, j) = 0.0#
                 Next
             Next
@@ -391,74 +391,74 @@ Public Class AnIsoHCal4
             ' The normal block of D is built from EJoung and Rnyu over the common denominator r1;
             ' D(4..6) are the shear moduli Gshear. r1 = 0 gives Infinity or NaN rather than an
             ' exception.
-            r1 = 1.0# - 2.0# * AnIsoHCom.Rnyu(Nmat, 1) * AnIsoHCom.Rnyu(Nmat, 2) * AnIsoHCom.Rnyu(Nmat, 3)
-            rf = (AnIsoHCom.EJoung(Nmat, 2) / AnIsoHCom.EJoung(Nmat, 1)) * AnIsoHCom.Rnyu(Nmat, 1) ^ 2
-            rn = (AnIsoHCom.EJoung(Nmat, 3) / AnIsoHCom.EJoung(Nmat, 2)) * AnIsoHCom.Rnyu(Nmat, 2) ^ 2
-            rm = (AnIsoHCom.EJoung(Nmat, 1) / AnIsoHCom.EJoung(Nmat, 3)) * AnIsoHCom.Rnyu(Nmat, 3) ^ 2
+            r1 = 1.0# - 2.0# * Rnyu(Nmat, 1) * Rnyu(Nmat, 2) * Rnyu(Nmat, 3)
+            rf = (EJoung(Nmat, 2) / EJoung(Nmat, 1)) * Rnyu(Nmat, 1) ^ 2
+            rn = (EJoung(Nmat, 3) / EJoung(Nmat, 2)) * Rnyu(Nmat, 2) ^ 2
+            rm = (EJoung(Nmat, 1) / EJoung(Nmat, 3)) * Rnyu(Nmat, 3) ^ 2
             r1 = r1 - rf - rn - rm
-            rf = AnIsoHCom.EJoung(Nmat, 1) * AnIsoHCom.EJoung(Nmat, 2) * AnIsoHCom.EJoung(Nmat, 3)
+            rf = EJoung(Nmat, 1) * EJoung(Nmat, 2) * EJoung(Nmat, 3)
             r1 = r1 / rf
-            rn = 1.0# / AnIsoHCom.EJoung(Nmat, 3) - AnIsoHCom.Rnyu(Nmat, 2) ^ 2 / AnIsoHCom.EJoung(Nmat, 2)
-            D(1, 1) = rn / AnIsoHCom.EJoung(Nmat, 2) / r1  'r11/E2/r1
-            rn = 1.0! / AnIsoHCom.EJoung(Nmat, 1) - AnIsoHCom.Rnyu(Nmat, 3) ^ 2 / AnIsoHCom.EJoung(Nmat, 3)
-            D(2, 2) = rn / AnIsoHCom.EJoung(Nmat, 3) / r1    'r22./r1
-            rn = 1.0! / AnIsoHCom.EJoung(Nmat, 2) - AnIsoHCom.Rnyu(Nmat, 1) ^ 2 / AnIsoHCom.EJoung(Nmat, 1)
-            D(3, 3) = rn / AnIsoHCom.EJoung(Nmat, 1) / r1    'r33./r1
-            rf = AnIsoHCom.Rnyu(Nmat, 2) * AnIsoHCom.Rnyu(Nmat, 3) / AnIsoHCom.EJoung(Nmat, 2)
-            rn = AnIsoHCom.Rnyu(Nmat, 1) / AnIsoHCom.EJoung(Nmat, 1)
-            rm = (rf + rn) / AnIsoHCom.EJoung(Nmat, 3) / r1   'r12./r1
+            rn = 1.0# / EJoung(Nmat, 3) - Rnyu(Nmat, 2) ^ 2 / EJoung(Nmat, 2)
+            D(1, 1) = rn / EJoung(Nmat, 2) / r1  'r11/E2/r1
+            rn = 1.0! / EJoung(Nmat, 1) - Rnyu(Nmat, 3) ^ 2 / EJoung(Nmat, 3)
+            D(2, 2) = rn / EJoung(Nmat, 3) / r1    'r22./r1
+            rn = 1.0! / EJoung(Nmat, 2) - Rnyu(Nmat, 1) ^ 2 / EJoung(Nmat, 1)
+            D(3, 3) = rn / EJoung(Nmat, 1) / r1    'r33./r1
+            rf = Rnyu(Nmat, 2) * Rnyu(Nmat, 3) / EJoung(Nmat, 2)
+            rn = Rnyu(Nmat, 1) / EJoung(Nmat, 1)
+            rm = (rf + rn) / EJoung(Nmat, 3) / r1   'r12./r1
             D(1, 2) = rm
             D(2, 1) = rm
-            rf = AnIsoHCom.Rnyu(Nmat, 1) * AnIsoHCom.Rnyu(Nmat, 2) / AnIsoHCom.EJoung(Nmat, 1)
-            rn = AnIsoHCom.Rnyu(Nmat, 3) / AnIsoHCom.EJoung(Nmat, 3)
-            rm = (rf + rn) / AnIsoHCom.EJoung(Nmat, 2) / r1   'r13./r1
+            rf = Rnyu(Nmat, 1) * Rnyu(Nmat, 2) / EJoung(Nmat, 1)
+            rn = Rnyu(Nmat, 3) / EJoung(Nmat, 3)
+            rm = (rf + rn) / EJoung(Nmat, 2) / r1   'r13./r1
             D(1, 3) = rm
             D(3, 1) = rm
-            rf = AnIsoHCom.Rnyu(Nmat, 3) * AnIsoHCom.Rnyu(Nmat, 1) / AnIsoHCom.EJoung(Nmat, 3)
-            rn = AnIsoHCom.Rnyu(Nmat, 2) / AnIsoHCom.EJoung(Nmat, 2)
-            rm = (rf + rn) / AnIsoHCom.EJoung(Nmat, 1) / r1   'r23./r1
+            rf = Rnyu(Nmat, 3) * Rnyu(Nmat, 1) / EJoung(Nmat, 3)
+            rn = Rnyu(Nmat, 2) / EJoung(Nmat, 2)
+            rm = (rf + rn) / EJoung(Nmat, 1) / r1   'r23./r1
             D(2, 3) = rm
             D(3, 2) = rm
-            D(4, 4) = AnIsoHCom.Gshear(Nmat, 1)
-            D(5, 5) = AnIsoHCom.Gshear(Nmat, 2)
-            D(6, 6) = AnIsoHCom.Gshear(Nmat, 3)
+            D(4, 4) = Gshear(Nmat, 1)
+            D(5, 5) = Gshear(Nmat, 2)
+            D(6, 6) = Gshear(Nmat, 3)
         End If
 
-        For i = 1 To AnIsoHCom.Nvar
-            For j = i To AnIsoHCom.Nvar
+        For i = 1 To Nvar
+            For j = i To Nvar
                 Ek(i, j) = 0.0#
             Next
         Next
         iany = 0
 
         For j = 1 To NM
-            i = AnIsoHCom.NNelem(IE, j)
-            AnIsoHCom.Xe(j) = AnIsoHCom.Xdata(i)
-            AnIsoHCom.Ye(j) = AnIsoHCom.Ydata(i)
-            AnIsoHCom.Ze(j) = AnIsoHCom.Zdata(i)
+            i = NNelem(IE, j)
+            Xe(j) = Xdata(i)
+            Ye(j) = Ydata(i)
+            Ze(j) = Zdata(i)
 
-            If (AnIsoHCom.KindTemp = 0) Then
-                AnIsoHCom.TempE(j) = AnIsoHCom.Temp(i)        '絶対温度
-                AnIsoHCom.TempIE(j) = AnIsoHCom.TempInit(i)   '標準下限温度
+            If (KindTemp = 0) Then
+                TempE(j) = Temp(i)        '絶対温度
+                TempIE(j) = TempInit(i)   '標準下限温度
             End If
 
             ' NPrefer lists equation numbers in the same node-major x, y, z order as the columns
             ' of B and Ek.
-            kk = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(i) - 1)
-            For J1 = 1 To AnIsoHCom.Ndim
+            kk = Ndim * (Kcomp(i) - 1)
+            For J1 = 1 To Ndim
                 iany = iany + 1
                 kk = kk + 1
-                AnIsoHCom.NPrefer(iany) = Lcomp(kk)
+                NPrefer(iany) = Lcomp(kk)
             Next
         Next
 
-        If (istage = 0 And AnIsoHCom.NDmatrix > 1) Then
+        If (istage = 0 And NDmatrix > 1) Then
             kset = 1
             rn = 0
             rf = nbase + i1  'ベース指標
             rm = nbase + i2
-            For i = 1 To AnIsoHCom.Nvar
-                iany = AnIsoHCom.NPrefer(i)
+            For i = 1 To Nvar
+                iany = NPrefer(i)
                 If ((rf <= iany) And (iany <= rm)) Then
                     rn = 1
                     Exit For
@@ -470,7 +470,7 @@ Public Class AnIsoHCal4
             End If
         End If
 
-        If (AnIsoHCom.KindElem = 0) Then
+        If (KindElem = 0) Then
             Call CoeffMatrix(IE, istage)
         End If
 
@@ -487,61 +487,61 @@ Public Class AnIsoHCal4
         Dim r1 As Double
         Dim rf, rn, rm As Double
 
-        If (AnIsoHCom.KindElem = 0) Then NM = 20
+        If (KindElem = 0) Then NM = 20
 
-        nmat = AnIsoHCom.NumMat(IE)
+        nmat = NumMat(IE)
 
         If (nmat <> kb) Then       '材料が異なる場合
-            For i1 = 1 To AnIsoHCom.Nstress
-                For j1 = 1 To AnIsoHCom.Nstress
+            For i1 = 1 To Nstress
+                For j1 = 1 To Nstress
                     D(i1, j1) = 0.0#
                 Next
             Next
             kb = nmat
-            r1 = 1.0# - 2.0# * AnIsoHCom.Rnyu(nmat, 1) * AnIsoHCom.Rnyu(nmat, 2) * AnIsoHCom.Rnyu(nmat, 3)
-            rf = (AnIsoHCom.EJoung(nmat, 2) / AnIsoHCom.EJoung(nmat, 1)) * AnIsoHCom.Rnyu(nmat, 1) ^ 2
-            rn = (AnIsoHCom.EJoung(nmat, 3) / AnIsoHCom.EJoung(nmat, 2)) * AnIsoHCom.Rnyu(nmat, 2) ^ 2
-            rm = (AnIsoHCom.EJoung(nmat, 1) / AnIsoHCom.EJoung(nmat, 3)) * AnIsoHCom.Rnyu(nmat, 3) ^ 2
+            r1 = 1.0# - 2.0# * Rnyu(nmat, 1) * Rnyu(nmat, 2) * Rnyu(nmat, 3)
+            rf = (EJoung(nmat, 2) / EJoung(nmat, 1)) * Rnyu(nmat, 1) ^ 2
+            rn = (EJoung(nmat, 3) / EJoung(nmat, 2)) * Rnyu(nmat, 2) ^ 2
+            rm = (EJoung(nmat, 1) / EJoung(nmat, 3)) * Rnyu(nmat, 3) ^ 2
             r1 = r1 - rf - rn - rm
-            rf = AnIsoHCom.EJoung(nmat, 1) * AnIsoHCom.EJoung(nmat, 2) * AnIsoHCom.EJoung(nmat, 3)
+            rf = EJoung(nmat, 1) * EJoung(nmat, 2) * EJoung(nmat, 3)
             r1 = r1 / rf
-            rn = 1.0# / AnIsoHCom.EJoung(nmat, 3) - AnIsoHCom.Rnyu(nmat, 2) ^ 2 / AnIsoHCom.EJoung(nmat, 2)
-            D(1, 1) = rn / AnIsoHCom.EJoung(nmat, 2) / r1  'r11/E2/r1
-            rn = 1.0! / AnIsoHCom.EJoung(nmat, 1) - AnIsoHCom.Rnyu(nmat, 3) ^ 2 / AnIsoHCom.EJoung(nmat, 3)
-            D(2, 2) = rn / AnIsoHCom.EJoung(nmat, 3) / r1    'r22./r1
-            rn = 1.0! / AnIsoHCom.EJoung(nmat, 2) - AnIsoHCom.Rnyu(nmat, 1) ^ 2 / AnIsoHCom.EJoung(nmat, 1)
-            D(3, 3) = rn / AnIsoHCom.EJoung(nmat, 1) / r1    'r33./r1
-            rf = AnIsoHCom.Rnyu(nmat, 2) * AnIsoHCom.Rnyu(nmat, 3) / AnIsoHCom.EJoung(nmat, 2)
-            rn = AnIsoHCom.Rnyu(nmat, 1) / AnIsoHCom.EJoung(nmat, 1)
-            rm = (rf + rn) / AnIsoHCom.EJoung(nmat, 3) / r1   'r12./r1
+            rn = 1.0# / EJoung(nmat, 3) - Rnyu(nmat, 2) ^ 2 / EJoung(nmat, 2)
+            D(1, 1) = rn / EJoung(nmat, 2) / r1  'r11/E2/r1
+            rn = 1.0! / EJoung(nmat, 1) - Rnyu(nmat, 3) ^ 2 / EJoung(nmat, 3)
+            D(2, 2) = rn / EJoung(nmat, 3) / r1    'r22./r1
+            rn = 1.0! / EJoung(nmat, 2) - Rnyu(nmat, 1) ^ 2 / EJoung(nmat, 1)
+            D(3, 3) = rn / EJoung(nmat, 1) / r1    'r33./r1
+            rf = Rnyu(nmat, 2) * Rnyu(nmat, 3) / EJoung(nmat, 2)
+            rn = Rnyu(nmat, 1) / EJoung(nmat, 1)
+            rm = (rf + rn) / EJoung(nmat, 3) / r1   'r12./r1
             D(1, 2) = rm
             D(2, 1) = rm
-            rf = AnIsoHCom.Rnyu(nmat, 1) * AnIsoHCom.Rnyu(nmat, 2) / AnIsoHCom.EJoung(nmat, 1)
-            rn = AnIsoHCom.Rnyu(nmat, 3) / AnIsoHCom.EJoung(nmat, 3)
-            rm = (rf + rn) / AnIsoHCom.EJoung(nmat, 2) / r1   'r13./r1
+            rf = Rnyu(nmat, 1) * Rnyu(nmat, 2) / EJoung(nmat, 1)
+            rn = Rnyu(nmat, 3) / EJoung(nmat, 3)
+            rm = (rf + rn) / EJoung(nmat, 2) / r1   'r13./r1
             D(1, 3) = rm
             D(3, 1) = rm
-            rf = AnIsoHCom.Rnyu(nmat, 3) * AnIsoHCom.Rnyu(nmat, 1) / AnIsoHCom.EJoung(nmat, 3)
-            rn = AnIsoHCom.Rnyu(nmat, 2) / AnIsoHCom.EJoung(nmat, 2)
-            rm = (rf + rn) / AnIsoHCom.EJoung(nmat, 1) / r1   'r23./r1
+            rf = Rnyu(nmat, 3) * Rnyu(nmat, 1) / EJoung(nmat, 3)
+            rn = Rnyu(nmat, 2) / EJoung(nmat, 2)
+            rm = (rf + rn) / EJoung(nmat, 1) / r1   'r23./r1
             D(2, 3) = rm
             D(3, 2) = rm
-            D(4, 4) = AnIsoHCom.Gshear(nmat, 1)
-            D(5, 5) = AnIsoHCom.Gshear(nmat, 2)
-            D(6, 6) = AnIsoHCom.Gshear(nmat, 3)
+            D(4, 4) = Gshear(nmat, 1)
+            D(5, 5) = Gshear(nmat, 2)
+            D(6, 6) = Gshear(nmat, 3)
         End If
-        For i1 = 1 To AnIsoHCom.Nvar
-            For j1 = i1 To AnIsoHCom.Nvar
+        For i1 = 1 To Nvar
+            For j1 = i1 To Nvar
                 Ek(i1, j1) = 0.0#
             Next
         Next
         For j1 = 1 To NM
-            i1 = AnIsoHCom.NNelem(IE, j1)
-            AnIsoHCom.Xe(j1) = AnIsoHCom.Xdata(i1)
-            AnIsoHCom.Ye(j1) = AnIsoHCom.Ydata(i1)
-            AnIsoHCom.Ze(j1) = AnIsoHCom.Zdata(i1)
+            i1 = NNelem(IE, j1)
+            Xe(j1) = Xdata(i1)
+            Ye(j1) = Ydata(i1)
+            Ze(j1) = Zdata(i1)
         Next
-        If (AnIsoHCom.KindElem = 0) Then
+        If (KindElem = 0) Then
             Call CoeffMatrix2(IE)
         End If
 
@@ -608,20 +608,20 @@ Public Class AnIsoHCal4
         Dim Xa, Ya, Za As Single
         Dim T1, T2, T3 As Single
 
-        Call AnIsoHCom.AxisCheck(1, AnIsoHCom.Nelem, AnIsoHCom.Rlenmax, AnIsoHCom.AxisMax, AnIsoHCom.AxisMin, AnIsoHCom.Xdata, AnIsoHCom.Ydata, AnIsoHCom.Zdata)
-        AnIsoHCom.EpsL = AnIsoHCom.Rlenmax * 0.00001
+        Call AxisCheck(1, Nelem, Rlenmax, AxisMax, AxisMin, Xdata, Ydata, Zdata)
+        EpsL = Rlenmax * 0.00001
 
-        If (AnIsoHCom.KindElem = 0) Then Ndm = 20
+        If (KindElem = 0) Then Ndm = 20
 
-        AnIsoHCom.CInc = 3.0#
-        AnIsoHCom.CRed = 0.2
+        CInc = 3.0#
+        CRed = 0.2
 
-        For I = 1 To AnIsoHCom.NforceA
-            Xa = AnIsoHCom.XFA(I)
-            Ya = AnIsoHCom.YFA(I)
-            Za = AnIsoHCom.ZFA(I)
+        For I = 1 To NforceA
+            Xa = XFA(I)
+            Ya = YFA(I)
+            Za = ZFA(I)
 
-            Call AnIsoHCom.ElemFA(Jelem, T1, T2, T3, Xa, Ya, Za)
+            Call ElemFA(Jelem, T1, T2, T3, Xa, Ya, Za)
             If (Jelem = 0) Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", , "データエラー")
                 Me.Close()
@@ -629,13 +629,13 @@ Public Class AnIsoHCal4
             End If
 
             For j = 1 To Ndm
-                IP = AnIsoHCom.NNelem(Jelem, j)
-                K = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1)
-                For l = 1 To AnIsoHCom.Ndim
+                IP = NNelem(Jelem, j)
+                K = Ndim * (Kcomp(IP) - 1)
+                For l = 1 To Ndim
                     K1 = K + l
-                    Fload(K1) = Fload(K1) + AnIsoHCom.Shape(j) * AnIsoHCom.ForceA(I, l)
+                    Fload(K1) = Fload(K1) + Shape(j) * ForceA(I, l)
                     If (Lcomp(K1) > 0) Then
-                        Tf(Lcomp(K1)) = Tf(Lcomp(K1)) + AnIsoHCom.Shape(j) * AnIsoHCom.ForceA(I, l)
+                        Tf(Lcomp(K1)) = Tf(Lcomp(K1)) + Shape(j) * ForceA(I, l)
                     End If
                 Next
             Next
@@ -652,14 +652,14 @@ Public Class AnIsoHCal4
         Dim I, J, K As Integer
         Dim IP As Integer
 
-        For I = 1 To AnIsoHCom.Nforce
-            IP = AnIsoHCom.KPforce(I)
-            K = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(IP) - 1)
-            For J = 1 To AnIsoHCom.Ndim
+        For I = 1 To Nforce
+            IP = KPforce(I)
+            K = Ndim * (Kcomp(IP) - 1)
+            For J = 1 To Ndim
                 K = K + 1
-                Fload(K) = AnIsoHCom.Force(I, J)
+                Fload(K) = Force(I, J)
                 If (Lcomp(K) > 0) Then
-                    Tf(Lcomp(K)) = AnIsoHCom.Force(I, J)
+                    Tf(Lcomp(K)) = Force(I, J)
                 End If
             Next
         Next
@@ -681,85 +681,85 @@ Public Class AnIsoHCal4
         Dim Rweight, Rad, Ptr1, Ptr2 As Double
         Dim Shapex(20) As Double
 
-        If (AnIsoHCom.KindElem = 0) Then Ndm = 20
+        If (KindElem = 0) Then Ndm = 20
 
-        If (AnIsoHCom.KindRevF > 0) Then            '回転体の場合
+        If (KindRevF > 0) Then            '回転体の場合
             ' Nrev stays 0 unless a rotating body is set and is passed to JacobElem as its stage
             ' argument. XG, YG, ZG are read only in that case.
             Nrev = 1
-            Vf = 6.283185! * AnIsoHCom.RevPS
+            Vf = 6.283185! * RevPS
             Vwt = Vf * Vf
         End If
         NumMaterial = 0
-        For I = 1 To AnIsoHCom.Nelem
-            K = AnIsoHCom.NumMat(I)
+        For I = 1 To Nelem
+            K = NumMat(I)
             If (K <> NumMaterial) Then
-                Rweight = AnIsoHCom.SpecWeight(K)
+                Rweight = SpecWeight(K)
                 NumMaterial = K
             End If
             For Li = 1 To Ndm
                 Shapex(Li) = 0.0#
-                J = AnIsoHCom.NNelem(I, Li)
-                AnIsoHCom.Xe(Li) = AnIsoHCom.Xdata(J)
-                AnIsoHCom.Ye(Li) = AnIsoHCom.Ydata(J)
-                AnIsoHCom.Ze(Li) = AnIsoHCom.Zdata(J)
+                J = NNelem(I, Li)
+                Xe(Li) = Xdata(J)
+                Ye(Li) = Ydata(J)
+                Ze(Li) = Zdata(J)
             Next
 
             V0s = 0.0#
             Vcent = 0.0#
-            If (AnIsoHCom.KindElem = 0) Then         '線形要素
+            If (KindElem = 0) Then         '線形要素
                 Ptr3 = 0
-                For Lk = 1 To AnIsoHCom.Ngaus
-                    Ptr2 = AnIsoHCom.PosGaus(Lk)
-                    For Lj = 1 To AnIsoHCom.Ngaus
-                        Ptr1 = AnIsoHCom.PosGaus(Lj)
-                        For Li = 1 To AnIsoHCom.Ngaus
+                For Lk = 1 To Ngaus
+                    Ptr2 = PosGaus(Lk)
+                    For Lj = 1 To Ngaus
+                        Ptr1 = PosGaus(Lj)
+                        For Li = 1 To Ngaus
                             Ptr3 = Ptr3 + 1
-                            Rad = AnIsoHCom.PosGaus(Li)
-                            Call AnIsoHCom.ShapeFunc(1, Ptr2, Ptr1, Rad)
-                            Call AnIsoHCom.JacobElem(I, Nrev, Ptr3, Detj)
-                            Vweight = Detj * AnIsoHCom.WeightG(Lk) * AnIsoHCom.WeightG(Lj) * AnIsoHCom.WeightG(Li)
+                            Rad = PosGaus(Li)
+                            Call ShapeFunc(1, Ptr2, Ptr1, Rad)
+                            Call JacobElem(I, Nrev, Ptr3, Detj)
+                            Vweight = Detj * WeightG(Lk) * WeightG(Lj) * WeightG(Li)
                             Vf = Rweight * Vweight
                             ' Weight is lumped by the diagonal of the consistent mass. Shapex(J)
                             ' accumulates the integral of weight × N_J², then is scaled below so
                             ' the nodal loads sum to the element weight V0s. Example: if Vcent
                             ' comes to half of V0s, every Shapex doubles.
-                            If (AnIsoHCom.KindGrav > 0) Then      '重力荷重の計算
+                            If (KindGrav > 0) Then      '重力荷重の計算
                                 V0s = V0s + Vf
                                 For J = 1 To 20
-                                    Cff = Vf * AnIsoHCom.Shape(J) * AnIsoHCom.Shape(J)
+                                    Cff = Vf * Shape(J) * Shape(J)
                                     Vcent = Vcent + Cff
                                     Shapex(J) = Shapex(J) + Cff
                                 Next
                             End If
                             '回転体の場合
-                            If (AnIsoHCom.KindRevF > 0) Then
+                            If (KindRevF > 0) Then
                                 ' Mass is weight divided by AccGrav. Times Vwt and the Gauss-point
                                 ' coordinates across the axis it gives the centrifugal load.
                                 ' KindRevF 1, 2, 3 selects the x, y or z axis, and the load acts
                                 ' in the other two directions.
-                                Vvol = Vf / AnIsoHCom.AccGrav   '回転体の場合
-                                Select Case AnIsoHCom.KindRevF
+                                Vvol = Vf / AccGrav   '回転体の場合
+                                Select Case KindRevF
                                     Case 1
                                         N0x = 2
                                         N0y = 3
-                                        Rvx = AnIsoHCom.YG(Ptr3)
-                                        Rvy = AnIsoHCom.ZG(Ptr3)
+                                        Rvx = YG(Ptr3)
+                                        Rvy = ZG(Ptr3)
                                     Case 2
                                         N0x = 3
                                         N0y = 1
-                                        Rvx = AnIsoHCom.ZG(Ptr3)
-                                        Rvy = AnIsoHCom.XG(Ptr3)
+                                        Rvx = ZG(Ptr3)
+                                        Rvy = XG(Ptr3)
                                     Case 3
                                         N0x = 1
                                         N0y = 2
-                                        Rvx = AnIsoHCom.XG(Ptr3)
-                                        Rvy = AnIsoHCom.YG(Ptr3)
+                                        Rvx = XG(Ptr3)
+                                        Rvy = YG(Ptr3)
                                 End Select
                                 For J = 1 To 20
-                                    Cff = Vvol * AnIsoHCom.Shape(J)
-                                    K = AnIsoHCom.NNelem(I, J)
-                                    KS = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(K) - 1)
+                                    Cff = Vvol * Shape(J)
+                                    K = NNelem(I, J)
+                                    KS = Ndim * (Kcomp(K) - 1)
                                     Nrev2 = KS + N0x
                                     Fload(Nrev2) = Fload(Nrev2) + Cff * Vwt * Rvx
                                     If (Lcomp(Nrev2) > 0) Then
@@ -778,15 +778,15 @@ Public Class AnIsoHCal4
             End If
 
             ' Skipped when no weight was integrated, which also avoids dividing by zero.
-            If (AnIsoHCom.KindGrav > 0 And Vcent <> 0.0#) Then
+            If (KindGrav > 0 And Vcent <> 0.0#) Then
                 Vcent = V0s / Vcent
                 For J = 1 To Ndm
                     Cff = Shapex(J) * Vcent
-                    K = AnIsoHCom.NNelem(I, J)
-                    KS = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(K) - 1)
+                    K = NNelem(I, J)
+                    KS = Ndim * (Kcomp(K) - 1)
                     For Lj = 1 To 3
                         KS = KS + 1
-                        Vf = Cff * AnIsoHCom.GravMulti(Lj)
+                        Vf = Cff * GravMulti(Lj)
                         Fload(KS) = Fload(KS) + Vf
                         If (Lcomp(KS) > 0) Then
                             Tf(Lcomp(KS)) = Tf(Lcomp(KS)) + Vf
@@ -815,47 +815,47 @@ Public Class AnIsoHCal4
         Dim Xc, Yc, Zc As Double
         Dim Ptr4(3) As Double
 
-        If (AnIsoHCom.KindElem = 0) Then
+        If (KindElem = 0) Then
             Ndm = 8
             Ndm2 = 20
             Nm2 = 4
         End If
-        For I = 1 To AnIsoHCom.Nsurf
-            J = AnIsoHCom.KPsurf(I, 1)
-            K1 = AnIsoHCom.KPsurf(I, 2)
-            If (AnIsoHCom.KindElem = 0) Then
-                Call AnIsoHCom.SurfaceCond(K1, J1, Jop, Ptr4)
+        For I = 1 To Nsurf
+            J = KPsurf(I, 1)
+            K1 = KPsurf(I, 2)
+            If (KindElem = 0) Then
+                Call SurfaceCond(K1, J1, Jop, Ptr4)
             End If
             For K = 1 To Ndm2
-                L = AnIsoHCom.NNelem(J, K)
-                AnIsoHCom.Xe(K) = AnIsoHCom.Xdata(L)
-                AnIsoHCom.Ye(K) = AnIsoHCom.Ydata(L)
-                AnIsoHCom.Ze(K) = AnIsoHCom.Zdata(L)
+                L = NNelem(J, K)
+                Xe(K) = Xdata(L)
+                Ye(K) = Ydata(L)
+                Ze(K) = Zdata(L)
             Next
             Xc = 0.0#
             Yc = 0.0#
             Zc = 0.0#
             For K = 2 To Ndm Step 2
                 K1 = Jop(K)
-                L = AnIsoHCom.NNelem(J, K1)
-                Xc = Xc + AnIsoHCom.Xdata(L)
-                Yc = Yc + AnIsoHCom.Ydata(L)
-                Zc = Zc + AnIsoHCom.Zdata(L)
+                L = NNelem(J, K1)
+                Xc = Xc + Xdata(L)
+                Yc = Yc + Ydata(L)
+                Zc = Zc + Zdata(L)
                 If (K = 2) Then
-                    Xa(2) = AnIsoHCom.Xdata(L)
-                    Ya(2) = AnIsoHCom.Ydata(L)
-                    Za(2) = AnIsoHCom.Zdata(L)
+                    Xa(2) = Xdata(L)
+                    Ya(2) = Ydata(L)
+                    Za(2) = Zdata(L)
                 ElseIf (K = 4) Then
-                    Xa(3) = AnIsoHCom.Xdata(L)
-                    Ya(3) = AnIsoHCom.Ydata(L)
-                    Za(3) = AnIsoHCom.Zdata(L)
+                    Xa(3) = Xdata(L)
+                    Ya(3) = Ydata(L)
+                    Za(3) = Zdata(L)
                 End If
             Next
             Xa(1) = Xc / Nm2
             Ya(1) = Yc / Nm2
             Za(1) = Zc / Nm2
-            Call AnIsoHCom.SurfaceVector(Rnorm, Xa, Ya, Za)
-            If (AnIsoHCom.KindElem = 0) Then
+            Call SurfaceVector(Rnorm, Xa, Ya, Za)
+            If (KindElem = 0) Then
                 ' J1 names the fixed natural coordinate Ni. Ii1 and Ii2 run over the Gauss points,
                 ' while Ptr4(Ni) keeps the face value set by SurfaceCond.
                 Select Case J1
@@ -873,26 +873,26 @@ Public Class AnIsoHCal4
                         Ni = 1
                 End Select
                 Js = 0
-                For J0x = 1 To AnIsoHCom.Ngaus
-                    Ptr4(Ii1) = AnIsoHCom.PosGaus(J0x)
-                    For K = 1 To AnIsoHCom.Ngaus
-                        Ptr4(Ii2) = AnIsoHCom.PosGaus(K)
+                For J0x = 1 To Ngaus
+                    Ptr4(Ii1) = PosGaus(J0x)
+                    For K = 1 To Ngaus
+                        Ptr4(Ii2) = PosGaus(K)
                         Js = Js + 1
-                        Call AnIsoHCom.ShapeFunc(1, Ptr4(1), Ptr4(2), Ptr4(3))
-                        Call AnIsoHCom.JacobElem2(J, Js, Detj, Jop)
+                        Call ShapeFunc(1, Ptr4(1), Ptr4(2), Ptr4(3))
+                        Call JacobElem2(J, Js, Detj, Jop)
                         Rvxy = 0.0#
                         ' The length of column Ni of RinvJ, times the two Gauss weights, serves as
                         ' the area factor at this surface point.
                         For Ip = 1 To 3
-                            Rvz = AnIsoHCom.RinvJ(Ip, Ni)
+                            Rvz = RinvJ(Ip, Ni)
                             Rvxy = Rvxy + Rvz * Rvz
                         Next
-                        Rvxy = Math.Sqrt(Rvxy) * AnIsoHCom.WeightG(J0x) * AnIsoHCom.WeightG(K)
+                        Rvxy = Math.Sqrt(Rvxy) * WeightG(J0x) * WeightG(K)
                         For Ip = 1 To 8
                             Kd1 = Jop(Ip)
-                            L = AnIsoHCom.Kcomp(AnIsoHCom.NNelem(J, Kd1))
-                            Rvz = AnIsoHCom.Pnorm(I) * AnIsoHCom.Shape(Kd1) * Rvxy
-                            Kd2 = AnIsoHCom.Ndim * (L - 1)
+                            L = Kcomp(NNelem(J, Kd1))
+                            Rvz = Pnorm(I) * Shape(Kd1) * Rvxy
+                            Kd2 = Ndim * (L - 1)
                             For Jcoor = 1 To 3
                                 Kd2 = Kd2 + 1
                                 Fload(Kd2) = Fload(Kd2) - Rvz * Rnorm(Jcoor)
@@ -926,55 +926,55 @@ Public Class AnIsoHCal4
         Dim Nindex(,) As Integer
         Dim Vindex(,) As Single
 
-        If (AnIsoHCom.KindElem = 0) Then
-            AnIsoHCom.Nvar = 60
+        If (KindElem = 0) Then
+            Nvar = 60
             Ndm2 = 8
         End If
-        AnIsoHCom.Nstress = 6
+        Nstress = 6
 
-        AnIsoHCom.Nall = AnIsoHCom.Ndim * AnIsoHCom.Npoint
-        ReDim AnIsoHCom.NPrefer(AnIsoHCom.Nvar)
-        ReDim Ek(AnIsoHCom.Nvar, AnIsoHCom.Nvar)
-        ReDim B(AnIsoHCom.Nstress, AnIsoHCom.Nvar)
-        ReDim D(AnIsoHCom.Nstress, AnIsoHCom.Nstress)
-        ReDim Db(AnIsoHCom.Nstress, AnIsoHCom.Nvar)
-        ReDim Nw(AnIsoHCom.Npoint)
-        ReDim Eu(AnIsoHCom.Nvar)
-        ReDim Sgaus(27, AnIsoHCom.Nstress)
-        ReDim Spoint(20, AnIsoHCom.Nstress)
-        ReDim Tp(AnIsoHCom.Npoint, AnIsoHCom.Nstress)
+        Nall = Ndim * Npoint
+        ReDim NPrefer(Nvar)
+        ReDim Ek(Nvar, Nvar)
+        ReDim B(Nstress, Nvar)
+        ReDim D(Nstress, Nstress)
+        ReDim Db(Nstress, Nvar)
+        ReDim Nw(Npoint)
+        ReDim Eu(Nvar)
+        ReDim Sgaus(27, Nstress)
+        ReDim Spoint(20, Nstress)
+        ReDim Tp(Npoint, Nstress)
 
-        NbxS = AnIsoHCom.NboundP      '点拘束の拘束数
+        NbxS = NboundP      '点拘束の拘束数
         ' Each restrained surface contributes Ndm2 (8) face nodes, so a node shared by faces or
         ' also listed as a point appears several times before merging.
-        If (AnIsoHCom.NboundS > 0) Then NbxS = NbxS + Ndm2 * AnIsoHCom.NboundS   '総拘束点数
+        If (NboundS > 0) Then NbxS = NbxS + Ndm2 * NboundS   '総拘束点数
         If (NbxS > 0) Then
-            ReDim Nlist(NbxS), Nindex(NbxS, AnIsoHCom.Ndim), Vindex(NbxS, AnIsoHCom.Ndim)
+            ReDim Nlist(NbxS), Nindex(NbxS, Ndim), Vindex(NbxS, Ndim)
             I = 0
-            If (AnIsoHCom.NboundP > 0) Then
-                For J = 1 To AnIsoHCom.NboundP
+            If (NboundP > 0) Then
+                For J = 1 To NboundP
                     I = I + 1
-                    Nlist(I) = AnIsoHCom.NrestP(J)
-                    For Lp = 1 To AnIsoHCom.Ndim
-                        Nindex(I, Lp) = AnIsoHCom.JdirectP(J, Lp)
-                        Vindex(I, Lp) = AnIsoHCom.VdirectP(J, Lp)
+                    Nlist(I) = NrestP(J)
+                    For Lp = 1 To Ndim
+                        Nindex(I, Lp) = JdirectP(J, Lp)
+                        Vindex(I, Lp) = VdirectP(J, Lp)
                     Next
                 Next
             End If
-            If (AnIsoHCom.NboundS > 0) Then
+            If (NboundS > 0) Then
                 ReDim Jop(8)
-                For J = 1 To AnIsoHCom.NboundS
-                    K = AnIsoHCom.KBsurf(J, 1)
-                    K1 = AnIsoHCom.KBsurf(J, 2)
-                    If (AnIsoHCom.KindElem = 0) Then
-                        Call AnIsoHCom.SurfaceSet(K, K1, Jop)
+                For J = 1 To NboundS
+                    K = KBsurf(J, 1)
+                    K1 = KBsurf(J, 2)
+                    If (KindElem = 0) Then
+                        Call SurfaceSet(K, K1, Jop)
                     End If
                     For Jp = 1 To Ndm2
                         I = I + 1
                         Nlist(I) = Jop(Jp)
-                        For Lp = 1 To AnIsoHCom.Ndim
-                            Nindex(I, Lp) = AnIsoHCom.JdirectS(J, Lp)
-                            Vindex(I, Lp) = AnIsoHCom.VdirectS(J, Lp)
+                        For Lp = 1 To Ndim
+                            Nindex(I, Lp) = JdirectS(J, Lp)
+                            Vindex(I, Lp) = VdirectS(J, Lp)
                         Next
                     Next
                 Next
@@ -985,7 +985,7 @@ Public Class AnIsoHCal4
             For I = 1 To NbxS - 1
                 For J = I + 1 To NbxS
                     If (Nlist(I) = Nlist(J)) Then
-                        For J1 = 1 To AnIsoHCom.Ndim
+                        For J1 = 1 To Ndim
                             If (Nindex(J, J1) > 0) Then
                                 L1 = 0
                                 If (Nindex(I, J1) = 0) Then
@@ -1008,7 +1008,7 @@ Public Class AnIsoHCal4
                 If (Nlist(I) > 0) Then Nbound = Nbound + 1
             Next
             ReDim Nrest(Nbound)
-            ReDim Jdirect(Nbound, AnIsoHCom.Ndim), Vdirect(Nbound, AnIsoHCom.Ndim)
+            ReDim Jdirect(Nbound, Ndim), Vdirect(Nbound, Ndim)
             ' Selection sort by node number into Nrest, O(NbxS²). Each chosen entry is zeroed in
             ' Nlist so it is not picked again.
             For I = 1 To Nbound
@@ -1026,7 +1026,7 @@ Public Class AnIsoHCal4
                     End If
                 Next
                 Nrest(I) = Nlist(L)
-                For Lp = 1 To AnIsoHCom.Ndim
+                For Lp = 1 To Ndim
                     Jdirect(I, Lp) = Nindex(L, Lp)
                     Vdirect(I, Lp) = Vindex(L, Lp)
                 Next
@@ -1040,7 +1040,7 @@ Public Class AnIsoHCal4
         ' ascends in DOF index.
         For Lp = 1 To Nbound
             Nlist(Lp) = 1
-            For I = 1 To AnIsoHCom.Ndim
+            For I = 1 To Ndim
                 If (Jdirect(Lp, I) <> 0) Then NBvar = NBvar + 1
             Next
         Next
@@ -1052,18 +1052,18 @@ Public Class AnIsoHCal4
                 If (Nlist(J) > 0) Then
                     If (K = 0) Then
                         L = J
-                        Ni = AnIsoHCom.Kcomp(Nrest(J))
+                        Ni = Kcomp(Nrest(J))
                         K = 1
                     Else
-                        If (AnIsoHCom.Kcomp(Nrest(J)) < Ni) Then
+                        If (Kcomp(Nrest(J)) < Ni) Then
                             L = J
-                            Ni = AnIsoHCom.Kcomp(Nrest(J))
+                            Ni = Kcomp(Nrest(J))
                         End If
                     End If
                 End If
             Next
-            Ni = AnIsoHCom.Ndim * (Ni - 1)
-            For Lp = 1 To AnIsoHCom.Ndim
+            Ni = Ndim * (Ni - 1)
+            For Lp = 1 To Ndim
                 If (Jdirect(L, Lp) <> 0) Then
                     M = M + 1
                     KBfix(M) = Ni + Lp
@@ -1072,8 +1072,8 @@ Public Class AnIsoHCal4
             Next
             Nlist(L) = 0
         Next
-        ReDim Lcomp(AnIsoHCom.Nall)
-        For I = 1 To AnIsoHCom.Nall
+        ReDim Lcomp(Nall)
+        For I = 1 To Nall
             Lcomp(I) = 1
         Next
         K = 0
@@ -1086,14 +1086,14 @@ Public Class AnIsoHCal4
             End If
         Next
         ' Example: 100 nodes × 3 = 300 DOFs with 12 zero fixes gives Neff 288.
-        Neff = AnIsoHCom.Nall - K
-        ReDim Tf(Neff), Fload(AnIsoHCom.Nall)
+        Neff = Nall - K
+        ReDim Tf(Neff), Fload(Nall)
 
         ' Free DOFs get equations 1..Neff in increasing DOF index, so Lcomp grows with the index;
         ' zero-fixed DOFs keep 0. Nothing in this class writes Tf(0), so reading Tf(Lcomp(...))
         ' for such a DOF yields 0.
         K = 0
-        For I = 1 To AnIsoHCom.Nall
+        For I = 1 To Nall
             If (Lcomp(I) > 0) Then
                 K = K + 1
                 Lcomp(I) = K
@@ -1101,30 +1101,30 @@ Public Class AnIsoHCal4
         Next
 
         '##### ガウス積分点の設定 ####
-        AnIsoHCom.PosGaus(3) = 0.7745967
+        PosGaus(3) = 0.7745967
         ' Three points per direction, 27 per element, matching Sgaus(27, …) and the 27 columns of
         ' Tr.
-        AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
-        AnIsoHCom.PosGaus(2) = 0.0#
-        AnIsoHCom.WeightG(1) = 0.5555556
-        AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
-        AnIsoHCom.WeightG(2) = 0.8888889
+        PosGaus(1) = -PosGaus(3)
+        PosGaus(2) = 0.0#
+        WeightG(1) = 0.5555556
+        WeightG(3) = WeightG(1)
+        WeightG(2) = 0.8888889
         '#### 集中荷重の設定 ####
-        If (AnIsoHCom.Nforce > 0) Then
+        If (Nforce > 0) Then
             ' FLoadSet assigns rather than adds, so it has to run first on the fresh Tf. A later
             ' force entry for the same node replaces an earlier one.
             Call FLoadSet()
         End If
         '#### 座標指定集中荷重の設定 ####
-        If (AnIsoHCom.NforceA > 0) Then
+        If (NforceA > 0) Then
             Call FALoadSet()
         End If
         '#### 分布荷重の設定 ####
-        If (AnIsoHCom.Nsurf > 0) Then
+        If (Nsurf > 0) Then
             Call HLoadSet()
         End If
         '#### 重力荷重＋回転荷重の設定 ####
-        If (AnIsoHCom.KindGrav > 0 Or AnIsoHCom.KindRevF > 0) Then
+        If (KindGrav > 0 Or KindRevF > 0) Then
             Call GLoadSet()
         End If
 
@@ -1149,14 +1149,14 @@ Public Class AnIsoHCal4
         Sr = New SolidBrush(Color.Black)
         Strb = ""
         Stra = "初期応力の荷重計算  "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
         J = 0
         System.Windows.Forms.Application.DoEvents()
         IT = 0
-        For I = 1 To AnIsoHCom.Nelem
+        For I = 1 To Nelem
             K = 0
             Call ElemMatrix(I, -1, J, mh, 0, 0, 0, K)
             If (IT < 99) Then
@@ -1198,9 +1198,9 @@ Public Class AnIsoHCal4
         System.Windows.Forms.Application.DoEvents()
         Strb = ""
         rstep = 0.0
-        rsum = AnIsoHCom.NDmatrix * (AnIsoHCom.NDmatrix + 1) / 2
-        For NDmax = AnIsoHCom.NDmatrix To 1 Step -1
-            If (NDmax = AnIsoHCom.NDmatrix) Then
+        rsum = NDmatrix * (NDmatrix + 1) / 2
+        For NDmax = NDmatrix To 1 Step -1
+            If (NDmax = NDmatrix) Then
                 k2 = Neff
             Else
                 k2 = NxF * NDmax
@@ -1255,9 +1255,9 @@ Public Class AnIsoHCal4
                 ' block and D is rebuilt for the first element. Further down it is reused as a row
                 ' index.
                 knn = 0
-                For IE = 1 To AnIsoHCom.Nelem
+                For IE = 1 To Nelem
                     Stra = "要素" & Str$(IE) & "   "
-                    Call AnIsoHCom.TimCal(1, Strb)
+                    Call TimCal(1, Strb)
                     Stra = Stra & Strb
                     Sdraw.Clear(Color.White)
                     Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1274,7 +1274,7 @@ Public Class AnIsoHCal4
                         Ncalen = 0
                     End If
                 Next
-                If (AnIsoHCom.Nspring > 0) Then
+                If (Nspring > 0) Then
                     Call SpringSetD(mh, Ibase, kgbn, kdb)
                 End If
                 ' Only prescribed displacements whose equation falls in the rows assembled for
@@ -1319,7 +1319,7 @@ Public Class AnIsoHCal4
                 ' 1 rows point at columns past k2, whose displacements an earlier pass already
                 ' solved, so they move to the right side. With mh 3 and Neff2 10, row 9 drops
                 ' column Ibase+11 and row 10 drops Ibase+11 and Ibase+12.
-                If (NDmax < AnIsoHCom.NDmatrix And k3 = NDmax) Then
+                If (NDmax < NDmatrix And k3 = NDmax) Then
                     For J = Neff2 - mh + 2 To Neff2
                         For J1 = Neff2 - J + 2 To mh
                             knn = Ibase + J
@@ -1369,10 +1369,10 @@ Public Class AnIsoHCal4
         Dim rt, rk, rm As Single
         Dim Mflag, Nclimit As Integer
 
-        rt = 1000.0! * AnIsoHCom.FreeMemoryGet()   '残り空きメモリー
+        rt = 1000.0! * FreeMemoryGet()   '残り空きメモリー
         rm = 8.0# * Neff * mb * (1 + 0.05)              '必要メモリーに0.05の余裕を見る
         If (rm < rt) Then
-            AnIsoHCom.NDmatrix = 1  '行列分割なし
+            NDmatrix = 1  '行列分割なし
         Else
             ' Even one block needs about (mb + 10) × (mb + 100) Doubles; below that the run stops.
             ' End ends the whole application at once, not only this form.
@@ -1393,20 +1393,20 @@ Public Class AnIsoHCal4
             ' rk is the number of rows a block can hold after reserving mb overlap rows. With rt
             ' 200,000,000 and mb 1500: 200,000,000 / 8 / 1510 − 1500 ≈ 15056. Neff 30000 then
             ' gives CInt(30000 / 15056 + 1) = CInt(2.99) = 3 blocks.
-            AnIsoHCom.NDmatrix = CInt(Neff / rk + 1)
+            NDmatrix = CInt(Neff / rk + 1)
         End If
-        If (AnIsoHCom.NDmatrix = 1) Then  '行列分割なし
+        If (NDmatrix = 1) Then  '行列分割なし
             ReDim Tk(Neff, mb)
         Else                              '行列分割あり
             ReDim Tfbuf(Neff), VBmat(NBvar, mb)
             Nclimit = 0         'エラーフラグ
             ' NxF is Neff divided by the block count, rounded up, so NDmatrix blocks of NxF rows
             ' cover every equation. In the example, 30000 / 3 gives 10000.
-            NxF = Int(Neff / AnIsoHCom.NDmatrix)
-            If (Neff Mod AnIsoHCom.NDmatrix > 0) Then NxF = NxF + 1
+            NxF = Int(Neff / NDmatrix)
+            If (Neff Mod NDmatrix > 0) Then NxF = NxF + 1
             ' The last block gets Neff − NxF × (NDmatrix − 1) rows and must hold at least mb of
             ' them. Otherwise the run stops, naming Neff / (mb + 1) as the block count limit.
-            If ((Neff - NxF * (AnIsoHCom.NDmatrix - 1)) < mb) Then
+            If ((Neff - NxF * (NDmatrix - 1)) < mb) Then
                 Nclimit = 1
             End If
             If (Nclimit = 0) Then
@@ -1416,13 +1416,13 @@ Public Class AnIsoHCal4
                     ReDim Tk(NxF + mb - 1, mb)
                 Catch
                     MsgBox("ＦＥＭ行列の分割メモリーがオーバーしました！" & Chr(13) & Chr(10) &
-                           "自動分割の分割数" & LTrim(Str$(AnIsoHCom.NDmatrix)) & "では不足です。", , "メモリーエラー")
+                           "自動分割の分割数" & LTrim(Str$(NDmatrix)) & "では不足です。", , "メモリーエラー")
                     Me.Close()
                 End Try
             Else
                 Mflag = Int(Neff / (mb + 1))
                 MsgBox("ＦＥＭ行列分割数が大きすぎます！" & Chr(13) & Chr(10) _
-                     & "自動分割の分割数" & LTrim(Str$(AnIsoHCom.NDmatrix)) & "を" & Str$(Mflag) & "以下にできません。", , "計算条件エラー")
+                     & "自動分割の分割数" & LTrim(Str$(NDmatrix)) & "を" & Str$(Mflag) & "以下にできません。", , "計算条件エラー")
                 Me.Close()
             End If
         End If
@@ -1458,10 +1458,10 @@ Public Class AnIsoHCal4
         Dim Cstring As String
 
         ' SwK stays open until the end of Load; every result routine writes to it.
-        SwK = New System.IO.StreamWriter(AnIsoHCom.Fy)
+        SwK = New System.IO.StreamWriter(Fy)
         SwK.WriteLine("＜＜異方性3D熱応力解析の計算結果＞＞")
-        SwK.WriteLine(AnIsoHCom.Title)
-        Cstring = "［入力データファイル］," & AnIsoHCom.Fm
+        SwK.WriteLine(Title)
+        Cstring = "［入力データファイル］," & Fm
         SwK.WriteLine(Cstring)
         SwK.WriteLine("-----------------------------------------------")
 
@@ -1473,15 +1473,15 @@ Public Class AnIsoHCal4
         Dim Cr As String
         Dim Ma, Mp As Integer
 
-        If (AnIsoHCom.NDmatrix > 1) Then
-            Cr = "ＦＥＭ行列分割数," & Str$(AnIsoHCom.NDmatrix)
+        If (NDmatrix > 1) Then
+            Cr = "ＦＥＭ行列分割数," & Str$(NDmatrix)
             SwK.WriteLine(Cr)
         End If
         SwK.WriteLine("-----------------------------------------------")
         SwK.WriteLine("＊＊＊ 計算結果（バンドマトリックス法） ＊＊＊")
         Cr = "計算マトリックスの変数個数、ハーフバンド幅、保存インデックス数"
         SwK.WriteLine(Cr)
-        If (AnIsoHCom.NDmatrix = 1) Then
+        If (NDmatrix = 1) Then
             Ma = Neff
         Else
             Ma = NxF + mb - 1
@@ -1503,8 +1503,8 @@ Public Class AnIsoHCal4
 
         SwK.WriteLine("＊＊ 変位の出力 ＊＊")
         SwK.WriteLine("＜節点番号、δX、δY、δZ＞")
-        For I = 1 To AnIsoHCom.Npoint
-            J = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(I) - 1)
+        For I = 1 To Npoint
+            J = Ndim * (Kcomp(I) - 1)
             For k = 1 To 3
                 ' Zero-fixed DOFs read Tf(0), which stays 0. DispMax compares absolute values but
                 ' keeps the sign; on a tie the first node stays.
@@ -1531,10 +1531,10 @@ Public Class AnIsoHCal4
         SwK.WriteLine(Cr2)
         SwK.WriteLine("＜最大値データ＞")
         SwK.WriteLine(Cr)
-        AnIsoHCom.CalcRes = "＜最大値データ＞" & AnIsoHCom.Cr & Cr
+        CalcRes = "＜最大値データ＞" & AnIsoHCom.Cr & Cr
         Cr = "変数項目、  最大値、        節点番号"
         SwK.WriteLine(Cr)
-        AnIsoHCom.CalcRes = AnIsoHCom.CalcRes & AnIsoHCom.Cr & Cr
+        CalcRes = CalcRes & AnIsoHCom.Cr & Cr
         For k = 1 To 3
             Select Case k
                 Case 1
@@ -1577,7 +1577,7 @@ Public Class AnIsoHCal4
             Cr = Cr & Space(10 - Len(Cr)) & Str$(StMax(k)) & ",  "
             Cr = Cr & Space(30 - Len(Cr)) & Str$(KStMax(k))
             SwK.WriteLine(Cr)
-            AnIsoHCom.CalcRes = AnIsoHCom.CalcRes & AnIsoHCom.Cr & Cr
+            CalcRes = CalcRes & AnIsoHCom.Cr & Cr
         Next
 
     End Sub
@@ -1652,7 +1652,7 @@ Public Class AnIsoHCal4
         Iten = Fw3
         Dtim = 0
         Time1 = Now
-        Pst = TimeLap(AnIsoHCom.Timst, Time1)
+        Pst = TimeLap(Timst, Time1)
         System.Windows.Forms.Application.DoEvents()
         Ic = 0
         For K = 1 To Neff - 1
@@ -1679,7 +1679,7 @@ Public Class AnIsoHCal4
             Iten = Iten - 1
             If (Iten <= 0) Then
                 Stra = "ｿﾙﾊﾞｰ1  k=" & Str$(K) & "  "
-                Call AnIsoHCom.TimCal(1, Strb)
+                Call TimCal(1, Strb)
                 Stra = Stra & Strb
                 Sdraw.Clear(Color.White)
                 Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1692,7 +1692,7 @@ Public Class AnIsoHCal4
                 ' fraction passed is Fw4 − 0.23 and the remaining fraction is Fw.
                 If ((Dtim > 0) And (Dtim < 9)) Then
                     Time2 = Now
-                    Pws = TimeLap(AnIsoHCom.Timst, Time2)
+                    Pws = TimeLap(Timst, Time2)
                     Pws = Pws - Pst
                     Call ReqTime(Fw4 - 0.23, Fw, Pws)
                 End If
@@ -1734,7 +1734,7 @@ Public Class AnIsoHCal4
         Strb = ""
 
         Stra = "ｿﾙﾊﾞｰ1D 計算中   "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1766,7 +1766,7 @@ Public Class AnIsoHCal4
             Iten = Iten - 1
             If (Iten <= 0) Then
                 Stra = "ｿﾙﾊﾞｰ1D  k=" & Str$(K) & "  "
-                Call AnIsoHCom.TimCal(1, Strb)
+                Call TimCal(1, Strb)
                 Stra = Stra & Strb
                 Sdraw.Clear(Color.White)
                 Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1803,7 +1803,7 @@ Public Class AnIsoHCal4
         Sr = New SolidBrush(Color.Black)
         Strb = ""
         Stra = "ｿﾙﾊﾞｰ2 計算中   "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1842,7 +1842,7 @@ Public Class AnIsoHCal4
         Sr = New SolidBrush(Color.Black)
         Strb = ""
         Stra = "ｿﾙﾊﾞｰ2D 計算中   "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -1874,33 +1874,33 @@ Public Class AnIsoHCal4
         Dim Rw As Single
         Dim U(3), V(3), VM(3), Fv(3), Vf(3) As Single
 
-        For I = 1 To AnIsoHCom.Nspring
-            If (AnIsoHCom.KPspring(I, 2) = 0) Then   '節点に作用する場合
-                K = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(AnIsoHCom.KPspring(I, 1)) - 1)
+        For I = 1 To Nspring
+            If (KPspring(I, 2) = 0) Then   '節点に作用する場合
+                K = Ndim * (Kcomp(KPspring(I, 1)) - 1)
                 For k1 = 1 To 3
                     K = K + 1
                     tn = Lcomp(K)
                     If (tn > 0) Then
-                        Tk(tn, 1) = Tk(tn, 1) - AnIsoHCom.Cspring(I, k1)
-                        Tf(tn) = Tf(tn) + AnIsoHCom.Fspring(I, k1)
+                        Tk(tn, 1) = Tk(tn, 1) - Cspring(I, k1)
+                        Tf(tn) = Tf(tn) + Fspring(I, k1)
                     End If
                 Next
             Else       '節点間に作用する場合
-                nm1 = AnIsoHCom.KPspring(I, 1)
-                n1J = AnIsoHCom.KPspring(I, 2)
-                U(1) = AnIsoHCom.Xdata(nm1)
-                U(2) = AnIsoHCom.Ydata(nm1)
-                U(3) = AnIsoHCom.Zdata(nm1)
-                V(1) = AnIsoHCom.Xdata(n1J)
-                V(2) = AnIsoHCom.Ydata(n1J)
-                V(3) = AnIsoHCom.Zdata(n1J)
-                Call AnIsoHCom.CosCalc2(U, V, VM)
+                nm1 = KPspring(I, 1)
+                n1J = KPspring(I, 2)
+                U(1) = Xdata(nm1)
+                U(2) = Ydata(nm1)
+                U(3) = Zdata(nm1)
+                V(1) = Xdata(n1J)
+                V(2) = Ydata(n1J)
+                V(3) = Zdata(n1J)
+                Call CosCalc2(U, V, VM)
                 For J = 1 To 3
-                    Fv(J) = AnIsoHCom.Cspring(I, 1) * VM(J)
-                    Vf(J) = AnIsoHCom.Fspring(I, 1) * VM(J)
+                    Fv(J) = Cspring(I, 1) * VM(J)
+                    Vf(J) = Fspring(I, 1) * VM(J)
                 Next
-                m2 = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(nm1) - 1)
-                n2 = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(n1J) - 1)
+                m2 = Ndim * (Kcomp(nm1) - 1)
+                n2 = Ndim * (Kcomp(n1J) - 1)
                 For J = 1 To 2
                     If (J = 1) Then
                         K = m2
@@ -1967,15 +1967,15 @@ Public Class AnIsoHCal4
 
         rb = nbase + i1  'ベース指標
         kl = nbase + i2
-        For I = 1 To AnIsoHCom.Nspring
-            If (AnIsoHCom.KPspring(I, 2) = 0) Then   '節点に作用する場合
-                k = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(AnIsoHCom.KPspring(I, 1)) - 1)
+        For I = 1 To Nspring
+            If (KPspring(I, 2) = 0) Then   '節点に作用する場合
+                k = Ndim * (Kcomp(KPspring(I, 1)) - 1)
                 For k1 = 1 To 3
                     k = k + 1
                     tn = Lcomp(k)
                     If ((rb <= tn) And (tn <= kl)) Then
-                        Tk(tn - nbase, 1) = Tk(tn - nbase, 1) - AnIsoHCom.Cspring(I, k1)
-                        Tf(tn) = Tf(tn) + AnIsoHCom.Fspring(I, k1)
+                        Tk(tn - nbase, 1) = Tk(tn - nbase, 1) - Cspring(I, k1)
+                        Tf(tn) = Tf(tn) + Fspring(I, k1)
                     End If
                 Next
             Else       '節点間に作用する場合
@@ -1998,11 +1998,11 @@ Public Class AnIsoHCal4
         '--------------------
         Dim I, J, k, kp, C_1 As Integer
 
-        For I = 1 To AnIsoHCom.Nvar
-            k = AnIsoHCom.NPrefer(I)
+        For I = 1 To Nvar
+            k = NPrefer(I)
             If (k > 0) Then
-                For J = I To AnIsoHCom.Nvar
-                    kp = AnIsoHCom.NPrefer(J)
+                For J = I To Nvar
+                    kp = NPrefer(J)
                     If (kp > 0) Then
                         If (k > kp) Then
                             C_1 = k - kp + 1
@@ -2032,11 +2032,11 @@ Public Class AnIsoHCal4
 
         rbase = nbase + i1  'ベース指標
         kp = nbase + i2
-        For I = 1 To AnIsoHCom.Nvar
-            k = AnIsoHCom.NPrefer(I)
+        For I = 1 To Nvar
+            k = NPrefer(I)
             If (k > 0) Then
-                For J = I To AnIsoHCom.Nvar
-                    tn = AnIsoHCom.NPrefer(J)
+                For J = I To Nvar
+                    tn = NPrefer(J)
                     If (tn > 0) Then
                         If (k > tn) Then     '下半部の場合
                             If ((rbase <= tn) And (tn <= kp)) Then 'base条件追加
@@ -2081,43 +2081,43 @@ Public Class AnIsoHCal4
 
         Strb = ""
         Stra = "応力 計算中   "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
 
-        If (AnIsoHCom.KindElem = 0) Then
+        If (KindElem = 0) Then
             NsG = 27
             nshape = 20
-            Call AnIsoHCom.TrSet(Tr)
+            Call TrSet(Tr)
         End If
 
         Ibase = 1
         init = 0
-        For Nm = 1 To AnIsoHCom.Nmat
+        For Nm = 1 To Nmat
             K = 0
-            If (AnIsoHCom.Nmat > 1) Then
+            If (Nmat > 1) Then
                 SwK.WriteLine("----------------------------------------------")
                 Stra = "材料番号," & Str$(Nm)
                 SwK.WriteLine(Stra)
             End If
-            For J = 1 To AnIsoHCom.Npoint
+            For J = 1 To Npoint
                 Nw(J) = 0
-                For NC = 1 To AnIsoHCom.Nstress
+                For NC = 1 To Nstress
                     Tp(J, NC) = 0.0#
                 Next
             Next
             System.Windows.Forms.Application.DoEvents()
             IT = 0
-            For IP = 1 To AnIsoHCom.Nelem
+            For IP = 1 To Nelem
 
-                If (AnIsoHCom.NumMat(IP) = Nm) Then              '材料番号の対象
+                If (NumMat(IP) = Nm) Then              '材料番号の対象
                     KC = 0
                     For I = 1 To nshape
-                        J = AnIsoHCom.NNelem(IP, I)
-                        MC = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(J) - 1)
+                        J = NNelem(IP, I)
+                        MC = Ndim * (Kcomp(J) - 1)
                         '*****　要素片集の節点変位データの取り出し　******
-                        For NC = 1 To AnIsoHCom.Ndim
+                        For NC = 1 To Ndim
                             KC = KC + 1
                             MC = MC + 1
                             ' Zero-fixed DOFs read Tf(0), which stays 0.
@@ -2130,20 +2130,20 @@ Public Class AnIsoHCal4
                     ' restarts at 0 for each material.
                     Call ElemMatrix(IP, Ibase, K, mh, 0, 0, 0, KC)
                     For I = 1 To nshape
-                        For NC = 1 To AnIsoHCom.Nstress
+                        For NC = 1 To Nstress
                             Spoint(I, NC) = 0.0#
                         Next
                         For MC = 1 To NsG
                             Vc = Tr(I, MC)
-                            For NC = 1 To AnIsoHCom.Nstress
+                            For NC = 1 To Nstress
                                 Spoint(I, NC) = Spoint(I, NC) + Vc * Sgaus(MC, NC)
                             Next
                         Next
                     Next
                     For I = 1 To nshape
-                        J = AnIsoHCom.Kcomp(AnIsoHCom.NNelem(IP, I))
+                        J = Kcomp(NNelem(IP, I))
                         Nw(J) = Nw(J) + 1
-                        For NC = 1 To AnIsoHCom.Nstress
+                        For NC = 1 To Nstress
                             Tp(J, NC) = Tp(J, NC) + Spoint(I, NC)
                         Next
                     Next
@@ -2163,8 +2163,8 @@ Public Class AnIsoHCal4
             SwK.WriteLine(Stra)
             System.Windows.Forms.Application.DoEvents()
             IT = 0
-            For J = 1 To AnIsoHCom.Npoint
-                K = AnIsoHCom.Kcomp(J)
+            For J = 1 To Npoint
+                K = Kcomp(J)
                 ' Nodes with no element of this material are skipped, which also keeps Nw from
                 ' being a zero divisor.
                 If (Nw(K) > 0) Then
@@ -2360,7 +2360,7 @@ Public Class AnIsoHCal4
         Me.Show()
         Strb = ""
         Istage = 0
-        Call AnIsoHCom.TimCal(Istage, Strb)
+        Call TimCal(Istage, Strb)
         Me.Label1.Text = "計算実施中！"
         Me.Label2.Text = "しばらくお待ちください。"
         Me.Label3.Text = ""
@@ -2371,21 +2371,21 @@ Public Class AnIsoHCal4
         Call ResFile1U()
         '#### 初期設定 ####
         Stra = "初期設定処理  "
-        Call AnIsoHCom.TimCal(1, Strb)
+        Call TimCal(1, Strb)
         Stra = Stra & Strb
         Sdraw.Clear(Color.White)
         Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
-        ReDim Xw(AnIsoHCom.Npoint), Yw(AnIsoHCom.Npoint), Zw(AnIsoHCom.Npoint)
-        Call AnIsoHCom.AxisValueTreat(Xw, Yw, Zw)    '座標配列処理
+        ReDim Xw(Npoint), Yw(Npoint), Zw(Npoint)
+        Call AxisValueTreat(Xw, Yw, Zw)    '座標配列処理
         ' Kcomp starts as the identity numbering; BandWidth2 and PnumImproveNew receive it and
         ' return the half bandwidth in Lband. From here on every DOF index is Ndim × (Kcomp(node)
         ' − 1) + direction.
-        ReDim AnIsoHCom.Kcomp(AnIsoHCom.Npoint), AnIsoHCom.KRcomp(AnIsoHCom.Npoint)
-        For I = 1 To AnIsoHCom.Npoint
-            AnIsoHCom.Kcomp(I) = I
+        ReDim Kcomp(Npoint), KRcomp(Npoint)
+        For I = 1 To Npoint
+            Kcomp(I) = I
         Next
-        Call AnIsoHCom.BandWidth2(Ibase, AnIsoHCom.Kcomp)
-        Call AnIsoHCom.PnumImproveNew(Lband, Ibase, Xw, Yw, Zw)
+        Call BandWidth2(Ibase, Kcomp)
+        Call PnumImproveNew(Lband, Ibase, Xw, Yw, Zw)
         Xw = Nothing
         Yw = Nothing
         Zw = Nothing
@@ -2404,7 +2404,7 @@ Public Class AnIsoHCal4
 
         ' Tfbuf keeps the full load vector, including the thermal loads InitStrain just added.
         ' Each split pass overwrites Tf during elimination and restores from this copy.
-        If (AnIsoHCom.NDmatrix > 1) Then
+        If (NDmatrix > 1) Then
             Me.Label2.Text = "分割計算を実施しています。"
             For I = 1 To Neff
                 Tfbuf(I) = Tf(I)
@@ -2412,13 +2412,13 @@ Public Class AnIsoHCal4
         End If
         Ibase = 0   '要素剛性マトリックスの計算時の保存指標
         Jp = 0    '保存指標
-        If (AnIsoHCom.NDmatrix < 2) Then
+        If (NDmatrix < 2) Then
             '#### 各要素マトリックスの計算 ####
             System.Windows.Forms.Application.DoEvents()
             IT = 0
-            For IP = 1 To AnIsoHCom.Nelem
+            For IP = 1 To Nelem
                 Stra = "要素" & Str$(IP) & "   "
-                Call AnIsoHCom.TimCal(1, Strb)
+                Call TimCal(1, Strb)
                 Stra = Stra & Strb
                 Sdraw.Clear(Color.White)
                 Sdraw.DrawString(Stra, Sfont, Sr, 1, 1)
@@ -2433,7 +2433,7 @@ Public Class AnIsoHCal4
                 End If
             Next
             '#### バネ要素の剛性マトリックスの計算 ####
-            If (AnIsoHCom.Nspring > 0) Then
+            If (Nspring > 0) Then
                 Call SpringSet()
             End If
             '#### 固定変位式の設定 ####
@@ -2467,7 +2467,7 @@ Public Class AnIsoHCal4
         ProgressBar1.Value = 100 * Pw / Fw2
         '#### 計算必要時間の表示 ####
         Time2 = Now     '現在時間の記録
-        Pbmem = TimeLap(AnIsoHCom.Timst, Time2)   '総所要時間
+        Pbmem = TimeLap(Timst, Time2)   '総所要時間
         ' Remaining time is elapsed × 0.2 / 0.8, a quarter of the time so far.
         Call ReqTime(0.8, 0.2, Pbmem)
         '##### 変位の出力 ####
@@ -2482,8 +2482,8 @@ Public Class AnIsoHCal4
         Call ResFile4()
         ProgressBar1.Value = 100
         Iret = 1
-        Call AnIsoHCom.TimCal(Iret, Strb)
-        Dim Mfree As Single = Int(AnIsoHCom.FreeMemoryGet() / 1000)
+        Call TimCal(Iret, Strb)
+        Dim Mfree As Single = Int(FreeMemoryGet() / 1000)
         Stra = "END   " & Strb & "   " & Str$(Mfree) & "MB" & " free"
         SwK.WriteLine(Stra)
         SwK.Close()
@@ -2493,11 +2493,11 @@ Public Class AnIsoHCal4
         Stra = "計算が終了しました。"
         Me.BringToFront()
         ' In batch mode no dialog is shown; Kfinish tells the caller the run ended.
-        If (AnIsoHCom.KindBatch = 0) Then
-            Stra = Stra & Chr(13) & Chr(10) & AnIsoHCom.CalcRes
+        If (KindBatch = 0) Then
+            Stra = Stra & Chr(13) & Chr(10) & CalcRes
             MsgBox(Stra, , "計算確認")
         Else
-            AnIsoHCom.Kfinish = 1
+            Kfinish = 1
         End If
         Sdraw.Dispose()
         Me.Close()

@@ -59,32 +59,32 @@ Public Class AnIsoHCal5
         Dim i, j, k, isum, jsum, ncode, ne, mfix As Integer
         Dim n1 As Integer, nc As Integer, np As Integer, kp As Integer
         Dim Rarea As Single, trf As Single
-        Dim Rbfo(AnIsoHCom.Ndim) As Single, Rv(AnIsoHCom.Nvar) As Single
-        Dim Tv(AnIsoHCom.Nvar) As Single
+        Dim Rbfo(Ndim) As Single, Rv(Nvar) As Single
+        Dim Tv(Nvar) As Single
         b1 = "＜節点番号、Ｆx、Ｆy、Ｆz＞"
         SwK.WriteLine("-----------------------------------------------")
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
         SwK.WriteLine(b1)
         ' Only KindElem 0 (20 nodes) sets n1; otherwise n1 stays 0 and the node loops do nothing.
-        If AnIsoHCom.KindElem = 0 Then n1 = 20
+        If KindElem = 0 Then n1 = 20
         kp = 0
         For k = 1 To Nbound
-            For j = 1 To AnIsoHCom.Ndim
+            For j = 1 To Ndim
                 Rbfo(j) = 0.0
             Next j
             mfix = Nrest(k)
-            For ne = 1 To AnIsoHCom.Nelem
+            For ne = 1 To Nelem
                 '構造点判定
                 nc = 0
                 For j = 1 To n1
-                    If AnIsoHCom.NNelem(ne, j) = mfix Then nc = j : Exit For
+                    If NNelem(ne, j) = mfix Then nc = j : Exit For
                 Next j
                 If nc > 0 Then
                     ncode = 0             '要素内の全自由度の荷重変形下の節点応力をTvに設定
                     For j = 1 To n1
-                        np = AnIsoHCom.NNelem(ne, j)
-                        i = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(np) - 1)
-                        For isum = 1 To AnIsoHCom.Ndim
+                        np = NNelem(ne, j)
+                        i = Ndim * (Kcomp(np) - 1)
+                        For isum = 1 To Ndim
                             ' Tf holds displacements here, so this must run after Solver2. Every
                             ' write to Tf in this class uses a positive index, so a dof with Lcomp
                             ' 0 reads Tf(0) as 0.
@@ -95,27 +95,27 @@ Public Class AnIsoHCal5
                     ElemMatrix2(ne, kp, Tv)
                     ' CoeffMatrix2 fills only the upper triangle, so the lower is mirrored before
                     ' the full product.
-                    For j = 2 To AnIsoHCom.Nvar
+                    For j = 2 To Nvar
                         For i = 1 To j - 1
                             Ek(j, i) = Ek(i, j)
                         Next i
                     Next j
-                    For j = 1 To AnIsoHCom.Nvar
+                    For j = 1 To Nvar
                         trf = 0.0
-                        For i = 1 To AnIsoHCom.Nvar
+                        For i = 1 To Nvar
                             trf = trf + Ek(j, i) * Tv(i)
                         Next i
                         Rv(j) = trf
                     Next j
-                    i = AnIsoHCom.Ndim * (nc - 1)
-                    For ncode = 1 To AnIsoHCom.Ndim
+                    i = Ndim * (nc - 1)
+                    For ncode = 1 To Ndim
                         i = i + 1 : Rbfo(ncode) = Rbfo(ncode) + Rv(i)
                     Next ncode
                 End If
             Next ne
             b1 = Str(mfix)
-            For j = 1 To AnIsoHCom.Ndim
-                Rbfo(j) = Rbfo(j) - Fload(AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(mfix) - 1) + j)
+            For j = 1 To Ndim
+                Rbfo(j) = Rbfo(j) - Fload(Ndim * (Kcomp(mfix) - 1) + j)
                 If Jdirect(k, j) = 0 Then Rbfo(j) = 0.0
                 b1 = b1 & ",  " & Str(Rbfo(j))
             Next j
@@ -129,22 +129,22 @@ Public Class AnIsoHCal5
     Private Sub BMatrix()
         Dim i, j, k As Integer, n1 As Integer
         '--------------------------------------------------Bマトリックス設定
-        If AnIsoHCom.KindElem = 0 Then n1 = 20
+        If KindElem = 0 Then n1 = 20
         '----------------------------
-        For k = 1 To AnIsoHCom.Nstress
-            For i = 1 To AnIsoHCom.Nvar : B(k, i) = 0.0 : Next i
+        For k = 1 To Nstress
+            For i = 1 To Nvar : B(k, i) = 0.0 : Next i
         Next k
         For j = 1 To n1
-            i = AnIsoHCom.Ndim * (j - 1)
-            B(1, i + 1) = AnIsoHCom.Dx(j)
-            B(2, i + 2) = AnIsoHCom.Dy(j)
-            B(3, i + 3) = AnIsoHCom.Dz(j)
-            B(4, i + 1) = AnIsoHCom.Dy(j)
-            B(4, i + 2) = AnIsoHCom.Dx(j)
-            B(5, i + 2) = AnIsoHCom.Dz(j)
-            B(5, i + 3) = AnIsoHCom.Dy(j)
-            B(6, i + 1) = AnIsoHCom.Dz(j)
-            B(6, i + 3) = AnIsoHCom.Dx(j)
+            i = Ndim * (j - 1)
+            B(1, i + 1) = Dx(j)
+            B(2, i + 2) = Dy(j)
+            B(3, i + 3) = Dz(j)
+            B(4, i + 1) = Dy(j)
+            B(4, i + 2) = Dx(j)
+            B(5, i + 2) = Dz(j)
+            B(5, i + 3) = Dy(j)
+            B(6, i + 1) = Dz(j)
+            B(6, i + 3) = Dx(j)
         Next j
     End Sub
 
@@ -160,29 +160,29 @@ Public Class AnIsoHCal5
         Dim vol, zeta, zetagp As Double, tp, tpave As Double, tpx(3), spx(3) As Double
         Dim trf, tg, tgp, Rgs, Rds As Double
         '--------------------------------------------------------ガウス積分点毎の要素内座標を求める
-        nm = AnIsoHCom.NumMat(ie) : iw = 0
-        For ig = 1 To AnIsoHCom.Ngaus
-            tg = AnIsoHCom.PosGaus(ig)
-            For jg = 1 To AnIsoHCom.Ngaus
-                tgp = AnIsoHCom.PosGaus(jg)
-                For lg = 1 To AnIsoHCom.Ngaus
-                    iw = iw + 1 : Rgs = AnIsoHCom.PosGaus(lg)
-                    AnIsoHCom.ShapeFunc(1, tg, tgp, Rgs)
-                    AnIsoHCom.JacobElem(ie, istage, iw, vol)
-                    zeta = vol * AnIsoHCom.WeightG(ig) _
-                    * AnIsoHCom.WeightG(jg) * AnIsoHCom.WeightG(lg)
+        nm = NumMat(ie) : iw = 0
+        For ig = 1 To Ngaus
+            tg = PosGaus(ig)
+            For jg = 1 To Ngaus
+                tgp = PosGaus(jg)
+                For lg = 1 To Ngaus
+                    iw = iw + 1 : Rgs = PosGaus(lg)
+                    ShapeFunc(1, tg, tgp, Rgs)
+                    JacobElem(ie, istage, iw, vol)
+                    zeta = vol * WeightG(ig) _
+                    * WeightG(jg) * WeightG(lg)
                     BMatrix()
                     If istage < 0 Then        '残留応力のTfを設定
                         ' KindTemp 0 uses the temperature change at each Gauss point; otherwise
                         ' there is one change per material.
-                        If AnIsoHCom.KindTemp = 0 Then
-                            tp = AnIsoHCom.TempG(iw) - AnIsoHCom.TempIG(iw)
+                        If KindTemp = 0 Then
+                            tp = TempG(iw) - TempIG(iw)
                         Else
-                            tp = AnIsoHCom.Temp(nm) - AnIsoHCom.TempInit(nm)
+                            tp = Temp(nm) - TempInit(nm)
                         End If
                         ' Thermal strain has normal parts only, with a separate α for each axis.
                         For idim = 1 To 3
-                            tpx(idim) = AnIsoHCom.Alpha(nm, idim) * tp
+                            tpx(idim) = Alpha(nm, idim) * tp
                         Next idim
                         '----------------
                         For idim = 1 To 3
@@ -195,24 +195,24 @@ Public Class AnIsoHCal5
                         ' D has no normal–shear coupling, so the thermal stress has no shear part
                         ' and only rows 1–3 of B contribute. Equation number 0 is skipped.
                         For idim = 1 To 20
-                            kd = 3 * (AnIsoHCom.Kcomp(AnIsoHCom.NNelem(ie, idim)) - 1)
-                            Fload(kd + 1) = Fload(kd + 1) + AnIsoHCom.Dx(idim) * spx(1)
-                            Fload(kd + 2) = Fload(kd + 2) + AnIsoHCom.Dy(idim) * spx(2)
-                            Fload(kd + 3) = Fload(kd + 3) + AnIsoHCom.Dz(idim) * spx(3)
+                            kd = 3 * (Kcomp(NNelem(ie, idim)) - 1)
+                            Fload(kd + 1) = Fload(kd + 1) + Dx(idim) * spx(1)
+                            Fload(kd + 2) = Fload(kd + 2) + Dy(idim) * spx(2)
+                            Fload(kd + 3) = Fload(kd + 3) + Dz(idim) * spx(3)
                             kd = 3 * (idim - 1)
-                            ncode = AnIsoHCom.NPrefer(kd + 1)
-                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + AnIsoHCom.Dx(idim) * spx(1)
-                            ncode = AnIsoHCom.NPrefer(kd + 2)
-                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + AnIsoHCom.Dy(idim) * spx(2)
-                            ncode = AnIsoHCom.NPrefer(kd + 3)
-                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + AnIsoHCom.Dz(idim) * spx(3)
+                            ncode = NPrefer(kd + 1)
+                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + Dx(idim) * spx(1)
+                            ncode = NPrefer(kd + 2)
+                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + Dy(idim) * spx(2)
+                            ncode = NPrefer(kd + 3)
+                            If ncode > 0 Then Tf(ncode) = Tf(ncode) + Dz(idim) * spx(3)
                         Next idim
                     Else                     '要素剛性マトリックスたBの直接積を設定
                         '-----------------------------B-dB
-                        For mn = 1 To AnIsoHCom.Nstress
-                            For i = 1 To AnIsoHCom.Nvar
+                        For mn = 1 To Nstress
+                            For i = 1 To Nvar
                                 Db(mn, i) = 0.0
-                                For j = 1 To AnIsoHCom.Nstress
+                                For j = 1 To Nstress
                                     trf = D(mn, j) * B(j, i)
                                     Db(mn, i) = Db(mn, i) + trf
                                 Next j
@@ -222,7 +222,7 @@ Public Class AnIsoHCal5
                             If istage > 0 Then   '単位熱荷重のサブケースＢx△Tiを設定
                                 Sgaus(iw, mn) = 0.0 : jgp = 0
                                 For idim = 1 To 20
-                                    For itemp = 1 To AnIsoHCom.Ndim
+                                    For itemp = 1 To Ndim
                                         jgp = jgp + 1
                                         trf = Db(mn, jgp) * Eu(jgp)
                                         Sgaus(iw, mn) = Sgaus(iw, mn) + trf
@@ -233,22 +233,22 @@ Public Class AnIsoHCal5
                         ' Only j ≥ i is filled; Store reads this triangle and BForceCalc mirrors
                         ' it.
                         If istage = 0 Then                    '要素剛性マトリックスを設定
-                            For lgp = 1 To AnIsoHCom.Nvar
-                                For jgp = lgp To AnIsoHCom.Nvar
-                                    For mn = 1 To AnIsoHCom.Nstress
+                            For lgp = 1 To Nvar
+                                For jgp = lgp To Nvar
+                                    For mn = 1 To Nstress
                                         trf = B(mn, lgp) * Db(mn, jgp) * zeta
                                         Ek(lgp, jgp) = Ek(lgp, jgp) + trf
                                     Next mn
                                 Next jgp
                             Next lgp
                         Else                                   'σi0をσiに設定(σi0=Db・ΔT)
-                            If AnIsoHCom.KindTemp = 0 Then
-                                tp = AnIsoHCom.TempG(iw) - AnIsoHCom.TempIG(iw)
+                            If KindTemp = 0 Then
+                                tp = TempG(iw) - TempIG(iw)
                             Else
-                                tp = AnIsoHCom.Temp(nm) - AnIsoHCom.TempInit(nm)
+                                tp = Temp(nm) - TempInit(nm)
                             End If
                             For idim = 1 To 3
-                                tpx(idim) = AnIsoHCom.Alpha(nm, idim) * tp
+                                tpx(idim) = Alpha(nm, idim) * tp
                             Next idim
                             For idim = 1 To 3
                                 spx(idim) = 0.0
@@ -278,29 +278,29 @@ Public Class AnIsoHCal5
         Dim vol, zeta, zetagp As Double, trf As Double, tg, tgp, Rgs As Double
         '--------------------------------------------------------ガウス積分点毎の要素内座標を求める
         iw = 0
-        For ig = 1 To AnIsoHCom.Ngaus
-            tg = AnIsoHCom.PosGaus(ig)
-            For jg = 1 To AnIsoHCom.Ngaus
-                tgp = AnIsoHCom.PosGaus(jg)
-                For lg = 1 To AnIsoHCom.Ngaus
-                    iw = iw + 1 : Rgs = AnIsoHCom.PosGaus(lg)
-                    AnIsoHCom.ShapeFunc(1, tg, tgp, Rgs)
-                    AnIsoHCom.JacobElem(ie, 0, iw, vol)
-                    zeta = vol * AnIsoHCom.WeightG(ig) * AnIsoHCom.WeightG(jg) * AnIsoHCom.WeightG(lg)
+        For ig = 1 To Ngaus
+            tg = PosGaus(ig)
+            For jg = 1 To Ngaus
+                tgp = PosGaus(jg)
+                For lg = 1 To Ngaus
+                    iw = iw + 1 : Rgs = PosGaus(lg)
+                    ShapeFunc(1, tg, tgp, Rgs)
+                    JacobElem(ie, 0, iw, vol)
+                    zeta = vol * WeightG(ig) * WeightG(jg) * WeightG(lg)
                     BMatrix()
                     '--------------------------------------------D-B
-                    For lgp = 1 To AnIsoHCom.Nstress
-                        For n = 1 To AnIsoHCom.Nvar
+                    For lgp = 1 To Nstress
+                        For n = 1 To Nvar
                             Db(lgp, n) = 0.0
-                            For i = 1 To AnIsoHCom.Nstress
+                            For i = 1 To Nstress
                                 Db(lgp, n) = Db(lgp, n) + D(lgp, i) * B(i, n)
                             Next i
                         Next n
                     Next lgp
                     '----------------------------------------------------要素剛性マトリックスKeeを設定
-                    For nc = 1 To AnIsoHCom.Nvar
-                        For nm = nc To AnIsoHCom.Nvar
-                            For i = 1 To AnIsoHCom.Nstress
+                    For nc = 1 To Nvar
+                        For nm = nc To Nvar
+                            For i = 1 To Nstress
                                 Ek(nc, nm) = Ek(nc, nm) + B(i, nc) * Db(i, nm) * zeta
                             Next i
                         Next nm
@@ -318,7 +318,7 @@ Public Class AnIsoHCal5
         Dim b1, c1 As String
         Dim kd, kp As Integer, nf As Integer
         nf = FreeFile()
-        c1 = AnIsoHCom.DirOpen & "\AnIsoHdebug2.dat"
+        c1 = DirOpen & "\AnIsoHdebug2.dat"
         FileOpen(nf, c1, OpenMode.Output)
         b1 = "Tfﾍﾞｸﾄﾙ" : WriteLine(nf, b1)
         kp = 0 : b1 = ""
@@ -339,72 +339,72 @@ Public Class AnIsoHCal5
         Dim mtype As Integer, n As Integer, n1 As Integer
         Dim ta As Double, tb As Double, tc As Double, td As Double
         '--------------------------------------------------------材料物性 Hook行列 Tee
-        If AnIsoHCom.KindElem = 0 Then n1 = 20
+        If KindElem = 0 Then n1 = 20
         '-------------------------------------------------------材料番号取得
-        mtype = AnIsoHCom.NumMat(ie)
+        mtype = NumMat(ie)
         If mtype <> kb Then
             '-------------------------------異方性行列
-            For i = 1 To AnIsoHCom.Nstress
-                For j = 1 To AnIsoHCom.Nstress
+            For i = 1 To Nstress
+                For j = 1 To Nstress
                     D(i, j) = 0.0
                 Next j
             Next i
             kb = mtype
             ' Closed-form inverse of the orthotropic compliance matrix, where ta is its
             ' determinant. A ta of 0 gives infinite or NaN entries, not an exception.
-            ta = 1.0 - 2.0 * AnIsoHCom.Rnyu(mtype, 1) * AnIsoHCom.Rnyu(mtype, 2) * AnIsoHCom.Rnyu(mtype, 3)
-            tb = AnIsoHCom.EJoung(mtype, 2) / AnIsoHCom.EJoung(mtype, 1) * AnIsoHCom.Rnyu(mtype, 1) ^ 2
-            tc = AnIsoHCom.EJoung(mtype, 3) / AnIsoHCom.EJoung(mtype, 2) * AnIsoHCom.Rnyu(mtype, 2) ^ 2
-            td = AnIsoHCom.EJoung(mtype, 1) / AnIsoHCom.EJoung(mtype, 3) * AnIsoHCom.Rnyu(mtype, 3) ^ 2
+            ta = 1.0 - 2.0 * Rnyu(mtype, 1) * Rnyu(mtype, 2) * Rnyu(mtype, 3)
+            tb = EJoung(mtype, 2) / EJoung(mtype, 1) * Rnyu(mtype, 1) ^ 2
+            tc = EJoung(mtype, 3) / EJoung(mtype, 2) * Rnyu(mtype, 2) ^ 2
+            td = EJoung(mtype, 1) / EJoung(mtype, 3) * Rnyu(mtype, 3) ^ 2
             ta = ta - tb - tc - td
-            tb = AnIsoHCom.EJoung(mtype, 1) * AnIsoHCom.EJoung(mtype, 2) * AnIsoHCom.EJoung(mtype, 3)
+            tb = EJoung(mtype, 1) * EJoung(mtype, 2) * EJoung(mtype, 3)
             ta = ta / tb
-            tc = 1.0 / AnIsoHCom.EJoung(mtype, 3) - AnIsoHCom.Rnyu(mtype, 2) ^ 2 / AnIsoHCom.EJoung(mtype, 2)
-            D(1, 1) = tc / AnIsoHCom.EJoung(mtype, 2) / ta
-            tc = 1.0F / AnIsoHCom.EJoung(mtype, 1) - AnIsoHCom.Rnyu(mtype, 3) ^ 2 / AnIsoHCom.EJoung(mtype, 3)
-            D(2, 2) = tc / AnIsoHCom.EJoung(mtype, 3) / ta
-            tc = 1.0F / AnIsoHCom.EJoung(mtype, 2) - AnIsoHCom.Rnyu(mtype, 1) ^ 2 / AnIsoHCom.EJoung(mtype, 1)
-            D(3, 3) = tc / AnIsoHCom.EJoung(mtype, 1) / ta
-            tb = AnIsoHCom.Rnyu(mtype, 2) * AnIsoHCom.Rnyu(mtype, 3) / AnIsoHCom.EJoung(mtype, 2)
-            tc = AnIsoHCom.Rnyu(mtype, 1) / AnIsoHCom.EJoung(mtype, 1)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 3) / ta
+            tc = 1.0 / EJoung(mtype, 3) - Rnyu(mtype, 2) ^ 2 / EJoung(mtype, 2)
+            D(1, 1) = tc / EJoung(mtype, 2) / ta
+            tc = 1.0F / EJoung(mtype, 1) - Rnyu(mtype, 3) ^ 2 / EJoung(mtype, 3)
+            D(2, 2) = tc / EJoung(mtype, 3) / ta
+            tc = 1.0F / EJoung(mtype, 2) - Rnyu(mtype, 1) ^ 2 / EJoung(mtype, 1)
+            D(3, 3) = tc / EJoung(mtype, 1) / ta
+            tb = Rnyu(mtype, 2) * Rnyu(mtype, 3) / EJoung(mtype, 2)
+            tc = Rnyu(mtype, 1) / EJoung(mtype, 1)
+            td = (tb + tc) / EJoung(mtype, 3) / ta
             D(1, 2) = td : D(2, 1) = td
-            tb = AnIsoHCom.Rnyu(mtype, 1) * AnIsoHCom.Rnyu(mtype, 2) / AnIsoHCom.EJoung(mtype, 1)
-            tc = AnIsoHCom.Rnyu(mtype, 3) / AnIsoHCom.EJoung(mtype, 3)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 2) / ta
+            tb = Rnyu(mtype, 1) * Rnyu(mtype, 2) / EJoung(mtype, 1)
+            tc = Rnyu(mtype, 3) / EJoung(mtype, 3)
+            td = (tb + tc) / EJoung(mtype, 2) / ta
             D(1, 3) = td : D(3, 1) = td
-            tb = AnIsoHCom.Rnyu(mtype, 3) * AnIsoHCom.Rnyu(mtype, 1) / AnIsoHCom.EJoung(mtype, 3)
-            tc = AnIsoHCom.Rnyu(mtype, 2) / AnIsoHCom.EJoung(mtype, 2)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 1) / ta
+            tb = Rnyu(mtype, 3) * Rnyu(mtype, 1) / EJoung(mtype, 3)
+            tc = Rnyu(mtype, 2) / EJoung(mtype, 2)
+            td = (tb + tc) / EJoung(mtype, 1) / ta
             D(2, 3) = td : D(3, 2) = td
             ' Shear compliance is diagonal, so the shear moduli go in directly.
-            D(4, 4) = AnIsoHCom.Gshear(mtype, 1)
-            D(5, 5) = AnIsoHCom.Gshear(mtype, 2)
-            D(6, 6) = AnIsoHCom.Gshear(mtype, 3)
+            D(4, 4) = Gshear(mtype, 1)
+            D(5, 5) = Gshear(mtype, 2)
+            D(6, 6) = Gshear(mtype, 3)
         End If
         '----------------------------------------------------要素剛性マトリックスKekを初期化
-        For i = 1 To AnIsoHCom.Nvar
-            For j = i To AnIsoHCom.Nvar
+        For i = 1 To Nvar
+            For j = i To Nvar
                 Ek(i, j) = 0.0
             Next j
         Next i
         '-------------------------------------------------------要素情報の設定
         len = 0
         For i = 1 To n1
-            n = AnIsoHCom.NNelem(ie, i)
-            AnIsoHCom.XE(i) = AnIsoHCom.Xdata(n) : AnIsoHCom.YE(i) = AnIsoHCom.Ydata(n)
-            AnIsoHCom.ZE(i) = AnIsoHCom.Zdata(n)
-            If AnIsoHCom.KindTemp = 0 Then
-                AnIsoHCom.TempE(i) = AnIsoHCom.Temp(n) : AnIsoHCom.TempIE(i) = AnIsoHCom.TempInit(n)
+            n = NNelem(ie, i)
+            XE(i) = Xdata(n) : YE(i) = Ydata(n)
+            ZE(i) = Zdata(n)
+            If KindTemp = 0 Then
+                TempE(i) = Temp(n) : TempIE(i) = TempInit(n)
             End If
-            ncode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(n) - 1)
-            For j = 1 To AnIsoHCom.Ndim
+            ncode = Ndim * (Kcomp(n) - 1)
+            For j = 1 To Ndim
                 ' NPrefer maps the 60 local dofs to equation numbers. The thermal branch of
                 ' CoeffMatrix and Store both read it, so it must be set first.
-                len = len + 1 : ncode = ncode + 1 : AnIsoHCom.NPrefer(len) = Lcomp(ncode)
+                len = len + 1 : ncode = ncode + 1 : NPrefer(len) = Lcomp(ncode)
             Next j
         Next i
-        If AnIsoHCom.KindElem = 0 Then CoeffMatrix(ie, istage)
+        If KindElem = 0 Then CoeffMatrix(ie, istage)
     End Sub
 
     ''' <summary>
@@ -415,60 +415,60 @@ Public Class AnIsoHCal5
         Dim mtype As Integer, n1 As Integer
         Dim ta As Double, tb As Double, tc As Double, td As Double
         '--------------------------------------------------------材料物性 Hook行列 Tee
-        If AnIsoHCom.KindElem = 0 Then n1 = 20
+        If KindElem = 0 Then n1 = 20
         '-------------------------------------------------------材料番号取得
-        mtype = AnIsoHCom.NumMat(ie)
+        mtype = NumMat(ie)
         If mtype <> kb Then
             '-------------------------------異方性行列
-            For i = 1 To AnIsoHCom.Nstress
-                For j = 1 To AnIsoHCom.Nstress
+            For i = 1 To Nstress
+                For j = 1 To Nstress
                     D(i, j) = 0.0
                 Next j
             Next i
             kb = mtype
-            ta = 1.0 - 2.0 * AnIsoHCom.Rnyu(mtype, 1) * AnIsoHCom.Rnyu(mtype, 2) * AnIsoHCom.Rnyu(mtype, 3)
-            tb = AnIsoHCom.EJoung(mtype, 2) / AnIsoHCom.EJoung(mtype, 1) * AnIsoHCom.Rnyu(mtype, 1) ^ 2
-            tc = AnIsoHCom.EJoung(mtype, 3) / AnIsoHCom.EJoung(mtype, 2) * AnIsoHCom.Rnyu(mtype, 2) ^ 2
-            td = AnIsoHCom.EJoung(mtype, 1) / AnIsoHCom.EJoung(mtype, 3) * AnIsoHCom.Rnyu(mtype, 3) ^ 2
+            ta = 1.0 - 2.0 * Rnyu(mtype, 1) * Rnyu(mtype, 2) * Rnyu(mtype, 3)
+            tb = EJoung(mtype, 2) / EJoung(mtype, 1) * Rnyu(mtype, 1) ^ 2
+            tc = EJoung(mtype, 3) / EJoung(mtype, 2) * Rnyu(mtype, 2) ^ 2
+            td = EJoung(mtype, 1) / EJoung(mtype, 3) * Rnyu(mtype, 3) ^ 2
             ta = ta - tb - tc - td
-            tb = AnIsoHCom.EJoung(mtype, 1) * AnIsoHCom.EJoung(mtype, 2) * AnIsoHCom.EJoung(mtype, 3)
+            tb = EJoung(mtype, 1) * EJoung(mtype, 2) * EJoung(mtype, 3)
             ta = ta / tb
-            tc = 1.0 / AnIsoHCom.EJoung(mtype, 3) - AnIsoHCom.Rnyu(mtype, 2) ^ 2 / AnIsoHCom.EJoung(mtype, 2)
-            D(1, 1) = tc / AnIsoHCom.EJoung(mtype, 2) / ta
-            tc = 1.0F / AnIsoHCom.EJoung(mtype, 1) - AnIsoHCom.Rnyu(mtype, 3) ^ 2 / AnIsoHCom.EJoung(mtype, 3)
-            D(2, 2) = tc / AnIsoHCom.EJoung(mtype, 3) / ta
-            tc = 1.0F / AnIsoHCom.EJoung(mtype, 2) - AnIsoHCom.Rnyu(mtype, 1) ^ 2 / AnIsoHCom.EJoung(mtype, 1)
-            D(3, 3) = tc / AnIsoHCom.EJoung(mtype, 1) / ta
-            tb = AnIsoHCom.Rnyu(mtype, 2) * AnIsoHCom.Rnyu(mtype, 3) / AnIsoHCom.EJoung(mtype, 2)
-            tc = AnIsoHCom.Rnyu(mtype, 1) / AnIsoHCom.EJoung(mtype, 1)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 3) / ta
+            tc = 1.0 / EJoung(mtype, 3) - Rnyu(mtype, 2) ^ 2 / EJoung(mtype, 2)
+            D(1, 1) = tc / EJoung(mtype, 2) / ta
+            tc = 1.0F / EJoung(mtype, 1) - Rnyu(mtype, 3) ^ 2 / EJoung(mtype, 3)
+            D(2, 2) = tc / EJoung(mtype, 3) / ta
+            tc = 1.0F / EJoung(mtype, 2) - Rnyu(mtype, 1) ^ 2 / EJoung(mtype, 1)
+            D(3, 3) = tc / EJoung(mtype, 1) / ta
+            tb = Rnyu(mtype, 2) * Rnyu(mtype, 3) / EJoung(mtype, 2)
+            tc = Rnyu(mtype, 1) / EJoung(mtype, 1)
+            td = (tb + tc) / EJoung(mtype, 3) / ta
             D(1, 2) = td : D(2, 1) = td
-            tb = AnIsoHCom.Rnyu(mtype, 1) * AnIsoHCom.Rnyu(mtype, 2) / AnIsoHCom.EJoung(mtype, 1)
-            tc = AnIsoHCom.Rnyu(mtype, 3) / AnIsoHCom.EJoung(mtype, 3)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 2) / ta
+            tb = Rnyu(mtype, 1) * Rnyu(mtype, 2) / EJoung(mtype, 1)
+            tc = Rnyu(mtype, 3) / EJoung(mtype, 3)
+            td = (tb + tc) / EJoung(mtype, 2) / ta
             D(1, 3) = td : D(3, 1) = td
-            tb = AnIsoHCom.Rnyu(mtype, 3) * AnIsoHCom.Rnyu(mtype, 1) / AnIsoHCom.EJoung(mtype, 3)
-            tc = AnIsoHCom.Rnyu(mtype, 2) / AnIsoHCom.EJoung(mtype, 2)
-            td = (tb + tc) / AnIsoHCom.EJoung(mtype, 1) / ta
+            tb = Rnyu(mtype, 3) * Rnyu(mtype, 1) / EJoung(mtype, 3)
+            tc = Rnyu(mtype, 2) / EJoung(mtype, 2)
+            td = (tb + tc) / EJoung(mtype, 1) / ta
             D(2, 3) = td : D(3, 2) = td
-            D(4, 4) = AnIsoHCom.Gshear(mtype, 1)
-            D(5, 5) = AnIsoHCom.Gshear(mtype, 2)
-            D(6, 6) = AnIsoHCom.Gshear(mtype, 3)
+            D(4, 4) = Gshear(mtype, 1)
+            D(5, 5) = Gshear(mtype, 2)
+            D(6, 6) = Gshear(mtype, 3)
         End If
         '-------------------------------------------------------要素剛性マトリックスKekを初期化
-        For i = 1 To AnIsoHCom.Nvar
-            For j = i To AnIsoHCom.Nvar
+        For i = 1 To Nvar
+            For j = i To Nvar
                 Ek(i, j) = 0.0
             Next j
         Next i
         '-------------------------------------------------------要素情報の設定
         ncode = 0
         For i = 1 To n1
-            n = AnIsoHCom.NNelem(ie, i)
-            AnIsoHCom.XE(i) = AnIsoHCom.Xdata(n) : AnIsoHCom.YE(i) = AnIsoHCom.Ydata(n)
-            AnIsoHCom.ZE(i) = AnIsoHCom.Zdata(n)
+            n = NNelem(ie, i)
+            XE(i) = Xdata(n) : YE(i) = Ydata(n)
+            ZE(i) = Zdata(n)
         Next i
-        If AnIsoHCom.KindElem = 0 Then CoeffMatrix2(ie)
+        If KindElem = 0 Then CoeffMatrix2(ie)
     End Sub
 
     ''' <summary>
@@ -512,16 +512,16 @@ Public Class AnIsoHCal5
         Dim rx, ry, rz As Single
         Dim n1 As Integer
         '-----------------------------
-        If AnIsoHCom.KindElem = 0 Then n1 = 20
+        If KindElem = 0 Then n1 = 20
         '-----------------------------
-        Call AnIsoHCom.AxisCheck(1, AnIsoHCom.Nelem, AnIsoHCom.Rlenmax, _
-        AnIsoHCom.AxisMax, AnIsoHCom.AxisMin, AnIsoHCom.Xdata, AnIsoHCom.Ydata, AnIsoHCom.Zdata)
+        Call AxisCheck(1, Nelem, Rlenmax, _
+        AxisMax, AxisMin, Xdata, Ydata, Zdata)
         ' EpsL, 1e-5 × Rlenmax, is the length tolerance handed to ElemFA.
-        AnIsoHCom.EpsL = AnIsoHCom.Rlenmax * 1.0E-05
-        AnIsoHCom.CInc = 3.0 : AnIsoHCom.CRed = 0.2
-        For j = 1 To AnIsoHCom.NforceA
-            rx = AnIsoHCom.XFA(j) : ry = AnIsoHCom.YFA(j) : rz = AnIsoHCom.ZFA(j)
-            Call AnIsoHCom.ElemFA(ie, gx, gy, gz, rx, ry, rz)
+        EpsL = Rlenmax * 1.0E-05
+        CInc = 3.0 : CRed = 0.2
+        For j = 1 To NforceA
+            rx = XFA(j) : ry = YFA(j) : rz = ZFA(j)
+            Call ElemFA(ie, gx, gy, gz, rx, ry, rz)
             ' ie = 0 means no element was found for the point.
             If ie = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", MsgBoxStyle.OkOnly, "データエラー")
@@ -530,15 +530,15 @@ Public Class AnIsoHCal5
             End If
             '主要節点に荷重(1,Ndim)を加える
             For i = 1 To n1
-                np = AnIsoHCom.NNelem(ie, i)                  '主要節点のコード番号
-                ncode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(np) - 1)
-                For ii = 1 To AnIsoHCom.Ndim
+                np = NNelem(ie, i)                  '主要節点のコード番号
+                ncode = Ndim * (Kcomp(np) - 1)
+                For ii = 1 To Ndim
                     '要素位置荷重を節点荷重に分配
                     nc = ncode + ii
-                    Fload(nc) = Fload(nc) + AnIsoHCom.Shape(i) * AnIsoHCom.ForceA(j, ii)
+                    Fload(nc) = Fload(nc) + Shape(i) * ForceA(j, ii)
                     If Lcomp(nc) > 0 Then _
                     Tf(Lcomp(nc)) = Tf(Lcomp(nc)) _
-                    + AnIsoHCom.Shape(i) * AnIsoHCom.ForceA(j, ii)
+                    + Shape(i) * ForceA(j, ii)
                 Next ii
             Next i
         Next j
@@ -551,13 +551,13 @@ Public Class AnIsoHCal5
         Dim ncode As Integer, np As Integer
         '----------------------------------
         '節点荷重のTf(L)
-        For j = 1 To AnIsoHCom.Nforce
-            np = AnIsoHCom.KPforce(j)
-            ncode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(np) - 1)
-            For i = 1 To AnIsoHCom.Ndim
+        For j = 1 To Nforce
+            np = KPforce(j)
+            ncode = Ndim * (Kcomp(np) - 1)
+            For i = 1 To Ndim
                 ncode = ncode + 1
-                Fload(ncode) = AnIsoHCom.Force(j, i)
-                If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = AnIsoHCom.Force(j, i)
+                Fload(ncode) = Force(j, i)
+                If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = Force(j, i)
             Next i
         Next j
     End Sub
@@ -576,72 +576,72 @@ Public Class AnIsoHCal5
         Dim mh, ms, n As Integer, n1 As Integer, n2 As Integer
         Dim mb As Integer, ml As Integer
         '-------------------------------------------------------
-        If AnIsoHCom.KindElem = 0 Then ms = 20
+        If KindElem = 0 Then ms = 20
         '-------------------------------------------------------遠心荷重-------------------
-        If AnIsoHCom.KindRevF > 0 Then
+        If KindRevF > 0 Then
             ml = 1
             ' grav is the angular speed 2π × RevPS. The force per unit mass is ω² times the
             ' distance from the axis.
-            grav = 6.283185F * AnIsoHCom.RevPS
+            grav = 6.283185F * RevPS
             ome2 = grav * grav
         End If
         mb = 0
-        For ie = 1 To AnIsoHCom.Nelem
-            n = AnIsoHCom.NumMat(ie)
-            If n <> mb Then rov = AnIsoHCom.SpecWeight(n) : mb = n
+        For ie = 1 To Nelem
+            n = NumMat(ie)
+            If n <> mb Then rov = SpecWeight(n) : mb = n
             '-------------------------------------------------要素情報の設定
             For i = 1 To ms
                 b(i) = 0.0
-                ip = AnIsoHCom.NNelem(ie, i)
-                AnIsoHCom.XE(i) = AnIsoHCom.Xdata(ip)
-                AnIsoHCom.YE(i) = AnIsoHCom.Ydata(ip)
-                AnIsoHCom.ZE(i) = AnIsoHCom.Zdata(ip)
+                ip = NNelem(ie, i)
+                XE(i) = Xdata(ip)
+                YE(i) = Ydata(ip)
+                ZE(i) = Zdata(ip)
             Next i
             '---------------------------------------
             wsum = 0.0 : wxsum = 0.0
-            If AnIsoHCom.KindElem = 0 Then
+            If KindElem = 0 Then
                 '-------------------------------------------------ガウス積分点毎の要素内座標を求める
                 kg = 0
-                For ig = 1 To AnIsoHCom.Ngaus
-                    phi = AnIsoHCom.PosGaus(ig)
-                    For jg = 1 To AnIsoHCom.Ngaus
-                        psi = AnIsoHCom.PosGaus(jg)
-                        For lg = 1 To AnIsoHCom.Ngaus
-                            kg = kg + 1 : psiz = AnIsoHCom.PosGaus(lg)
-                            AnIsoHCom.ShapeFunc(1, phi, psi, psiz)
-                            AnIsoHCom.JacobElem(ie, ml, kg, vol)
-                            zeta = vol * AnIsoHCom.WeightG(ig) * AnIsoHCom.WeightG(jg) * AnIsoHCom.WeightG(lg)
+                For ig = 1 To Ngaus
+                    phi = PosGaus(ig)
+                    For jg = 1 To Ngaus
+                        psi = PosGaus(jg)
+                        For lg = 1 To Ngaus
+                            kg = kg + 1 : psiz = PosGaus(lg)
+                            ShapeFunc(1, phi, psi, psiz)
+                            JacobElem(ie, ml, kg, vol)
+                            zeta = vol * WeightG(ig) * WeightG(jg) * WeightG(lg)
                             trfv = rov * zeta
                             '---------------------------------
-                            If AnIsoHCom.KindGrav > 0 Then
+                            If KindGrav > 0 Then
                                 wsum = wsum + trfv
                                 ' b(i) collects ρ·w·N_i², the diagonal of the consistent mass, for
                                 ' lumping.
                                 For i = 1 To 20
-                                    trf = trfv * AnIsoHCom.Shape(i)
-                                    trf = trf * AnIsoHCom.Shape(i)
+                                    trf = trfv * Shape(i)
+                                    trf = trf * Shape(i)
                                     wxsum = wxsum + trf : b(i) = b(i) + trf
                                 Next i
                             End If
                             '------------------------------------------------------
                             '遠心力、地球引力の設定
-                            If AnIsoHCom.KindRevF > 0 Then
+                            If KindRevF > 0 Then
                                 ' Dividing the weight by AccGrav gives the mass.
-                                rmass2 = trfv / AnIsoHCom.AccGrav
+                                rmass2 = trfv / AccGrav
                                 ' The axis is a coordinate axis through the origin, so the two
                                 ' Gauss point coordinates across it are the radius components.
                                 ' Case 1 turns about x and loads y and z.
-                                Select Case AnIsoHCom.KindRevF
+                                Select Case KindRevF
                                     Case 1
-                                        n1 = 2 : n2 = 3 : rlb = AnIsoHCom.YG(kg) : rlen = AnIsoHCom.ZG(kg)
+                                        n1 = 2 : n2 = 3 : rlb = YG(kg) : rlen = ZG(kg)
                                     Case 2
-                                        n1 = 3 : n2 = 1 : rlb = AnIsoHCom.ZG(kg) : rlen = AnIsoHCom.XG(kg)
+                                        n1 = 3 : n2 = 1 : rlb = ZG(kg) : rlen = XG(kg)
                                     Case 3
-                                        n1 = 1 : n2 = 2 : rlb = AnIsoHCom.XG(kg) : rlen = AnIsoHCom.YG(kg)
+                                        n1 = 1 : n2 = 2 : rlb = XG(kg) : rlen = YG(kg)
                                 End Select
                                 For i = 1 To 20
-                                    trf = rmass2 * AnIsoHCom.Shape(i) : ip = AnIsoHCom.NNelem(ie, i)
-                                    inode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(ip) - 1)
+                                    trf = rmass2 * Shape(i) : ip = NNelem(ie, i)
+                                    inode = Ndim * (Kcomp(ip) - 1)
                                     ncode = inode + n1 : If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = Tf(Lcomp(ncode)) + trf * ome2 * rlb
                                     Fload(ncode) = Fload(ncode) + trf * ome2 * rlb
                                     ncode = inode + n2 : If Lcomp(ncode) > 0 Then Tf(Lcomp(ncode)) = Tf(Lcomp(ncode)) + trf * ome2 * rlen
@@ -655,14 +655,14 @@ Public Class AnIsoHCal5
             ' Scaling by wsum / wxsum makes the 20 nodal shares add up to the element weight.
             ' Example: wsum = 12 and wxsum = 3 give rmass = 4, so b values totalling 3 become
             ' shares totalling 12. An element with wxsum = 0 gets no gravity load.
-            If AnIsoHCom.KindGrav > 0 And wxsum <> 0.0 Then
+            If KindGrav > 0 And wxsum <> 0.0 Then
                 rmass = wsum / wxsum
                 For i = 1 To ms
                     trfv = b(i) * rmass
-                    ip = AnIsoHCom.NNelem(ie, i)
-                    inode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(ip) - 1)
+                    ip = NNelem(ie, i)
+                    inode = Ndim * (Kcomp(ip) - 1)
                     For iw = 1 To 3
-                        inode = inode + 1 : trf = trfv * AnIsoHCom.GravMulti(iw)
+                        inode = inode + 1 : trf = trfv * GravMulti(iw)
                         Fload(inode) = Fload(inode) + trf
                         If Lcomp(inode) > 0 Then Tf(Lcomp(inode)) = Tf(Lcomp(inode)) + trf
                     Next iw
@@ -689,20 +689,20 @@ Public Class AnIsoHCal5
         Dim n1 As Integer, sua As Integer
         Dim RvSurf As Double
         '----------------------------------
-        If AnIsoHCom.KindElem = 0 Then
+        If KindElem = 0 Then
             ns = 8 : ms = 20 : sua = 4
         End If
         '-----------------------------
         '---------------------------------------------------------表面分布力----- {Rinvj}-{dx,dy,dz}
-        For [is] = 1 To AnIsoHCom.Nsurf
-            ie = AnIsoHCom.KPsurf([is], 1) : j = AnIsoHCom.KPsurf([is], 2)
-            If AnIsoHCom.KindElem = 0 Then
-                Call AnIsoHCom.SurfaceCond(j, im, mcode, Rgs)
+        For [is] = 1 To Nsurf
+            ie = KPsurf([is], 1) : j = KPsurf([is], 2)
+            If KindElem = 0 Then
+                Call SurfaceCond(j, im, mcode, Rgs)
             End If
             For i = 1 To ms
-                np = AnIsoHCom.NNelem(ie, i) : AnIsoHCom.XE(i) = AnIsoHCom.Xdata(np)
-                AnIsoHCom.YE(i) = AnIsoHCom.Ydata(np)
-                AnIsoHCom.ZE(i) = AnIsoHCom.Zdata(np)
+                np = NNelem(ie, i) : XE(i) = Xdata(np)
+                YE(i) = Ydata(np)
+                ZE(i) = Zdata(np)
             Next i
             '--------------------------------------------------表面ベクトルｎの計算
             vxu = 0.0 : vyu = 0.0 : vzu = 0.0
@@ -710,25 +710,25 @@ Public Class AnIsoHCal5
             ' give the two further points for SurfaceVector.
             For i = 2 To ns Step 2
                 j = mcode(i)
-                np = AnIsoHCom.NNelem(ie, j)
-                vxu = vxu + AnIsoHCom.Xdata(np)
-                vyu = vyu + AnIsoHCom.Ydata(np)
-                vzu = vzu + AnIsoHCom.Zdata(np)
+                np = NNelem(ie, j)
+                vxu = vxu + Xdata(np)
+                vyu = vyu + Ydata(np)
+                vzu = vzu + Zdata(np)
                 Select Case i
                     Case 2
-                        Rxcen(2) = AnIsoHCom.Xdata(np)
-                        Rycen(2) = AnIsoHCom.Ydata(np)
-                        Rzcen(2) = AnIsoHCom.Zdata(np)
+                        Rxcen(2) = Xdata(np)
+                        Rycen(2) = Ydata(np)
+                        Rzcen(2) = Zdata(np)
                     Case 4
-                        Rxcen(3) = AnIsoHCom.Xdata(np)
-                        Rycen(3) = AnIsoHCom.Ydata(np)
-                        Rzcen(3) = AnIsoHCom.Zdata(np)
+                        Rxcen(3) = Xdata(np)
+                        Rycen(3) = Ydata(np)
+                        Rzcen(3) = Zdata(np)
                 End Select
             Next i
             Rxcen(1) = vxu / sua : Rycen(1) = vyu / sua : Rzcen(1) = vzu / sua
-            Call AnIsoHCom.SurfaceVector(Rbuf, Rxcen, Rycen, Rzcen)
+            Call SurfaceVector(Rbuf, Rxcen, Rycen, Rzcen)
             '------------------------------------Gauss積分による面力の算定
-            If AnIsoHCom.KindElem = 0 Then
+            If KindElem = 0 Then
                 '------------------------------------------------------------座標比U、U'の設定
                 Select Case im
                     Case 1
@@ -740,25 +740,25 @@ Public Class AnIsoHCal5
                 End Select
                 '-----------------------------------------------------------
                 kp = 0
-                For ig = 1 To AnIsoHCom.Ngaus
-                    Rgs(mi) = AnIsoHCom.PosGaus(ig)
-                    For jg = 1 To AnIsoHCom.Ngaus
-                        Rgs(mj) = AnIsoHCom.PosGaus(jg) : kp = kp + 1
-                        AnIsoHCom.ShapeFunc(1, Rgs(1), Rgs(2), Rgs(3))
-                        AnIsoHCom.JacobElem2(ie, kp, deter, mcode)
+                For ig = 1 To Ngaus
+                    Rgs(mi) = PosGaus(ig)
+                    For jg = 1 To Ngaus
+                        Rgs(mj) = PosGaus(jg) : kp = kp + 1
+                        ShapeFunc(1, Rgs(1), Rgs(2), Rgs(3))
+                        JacobElem2(ie, kp, deter, mcode)
                         rvs = 0.0
                         For jm = 1 To 3
-                            trfx = AnIsoHCom.RinvJ(jm, mk) : rvs = rvs + trfx * trfx
+                            trfx = RinvJ(jm, mk) : rvs = rvs + trfx * trfx
                         Next jm
                         '------------------------------------------------Ｊをガウ積分
-                        rvs = Math.Sqrt(rvs) * AnIsoHCom.WeightG(ig) * AnIsoHCom.WeightG(jg)
+                        rvs = Math.Sqrt(rvs) * WeightG(ig) * WeightG(jg)
                         ' im is reused as the node counter; its face value was already used by the
                         ' Select above.
                         For im = 1 To 8
                             n1 = mcode(im)            '接点mcode
-                            ncode = AnIsoHCom.Kcomp(AnIsoHCom.NNelem(ie, n1))
-                            trfx = AnIsoHCom.Pnorm([is]) * AnIsoHCom.Shape(n1) * rvs
-                            mf = AnIsoHCom.Ndim * (ncode - 1)
+                            ncode = Kcomp(NNelem(ie, n1))
+                            trfx = Pnorm([is]) * Shape(n1) * rvs
+                            mf = Ndim * (ncode - 1)
                             For j = 1 To 3
                                 mf = mf + 1
                                 Fload(mf) = Fload(mf) - trfx * Rbuf(j)
@@ -781,51 +781,51 @@ Public Class AnIsoHCal5
         Dim n1 As Integer
         Dim mp(), nqq() As Integer, RFix(,) As Integer, Rbcod(,) As Single
         '------------------------------------------------------------Kekの設定
-        If AnIsoHCom.KindElem = 0 Then
+        If KindElem = 0 Then
             ' 60 = 20 nodes × 3 directions; n1 = 8 is the node count of one face, used to expand
             ' surface constraints.
-            AnIsoHCom.Nvar = 60 : n1 = 8
+            Nvar = 60 : n1 = 8
         End If
-        AnIsoHCom.Nstress = 6
-        AnIsoHCom.Nall = AnIsoHCom.Ndim * AnIsoHCom.Npoint
-        ReDim AnIsoHCom.NPrefer(AnIsoHCom.Nvar)
-        ReDim Ek(AnIsoHCom.Nvar, AnIsoHCom.Nvar)
-        ReDim B(AnIsoHCom.Nstress, AnIsoHCom.Nvar), D(AnIsoHCom.Nstress, AnIsoHCom.Nstress)
-        ReDim Db(AnIsoHCom.Nstress, AnIsoHCom.Nvar), Nw(AnIsoHCom.Npoint)
-        ReDim Eu(AnIsoHCom.Nvar), Sgaus(27, AnIsoHCom.Nstress), Spoint(20, AnIsoHCom.Nstress)
-        ReDim Tp(AnIsoHCom.Npoint, AnIsoHCom.Nstress)
+        Nstress = 6
+        Nall = Ndim * Npoint
+        ReDim NPrefer(Nvar)
+        ReDim Ek(Nvar, Nvar)
+        ReDim B(Nstress, Nvar), D(Nstress, Nstress)
+        ReDim Db(Nstress, Nvar), Nw(Npoint)
+        ReDim Eu(Nvar), Sgaus(27, Nstress), Spoint(20, Nstress)
+        ReDim Tp(Npoint, Nstress)
         '-------------------------------------------------------拘束境界条件の統合処理
-        nqz = AnIsoHCom.NboundP
+        nqz = NboundP
         ' nqz counts constraint entries before duplicates are merged, so it is an upper bound on
         ' Nbound.
-        If AnIsoHCom.NboundS > 0 Then nqz = nqz + n1 * AnIsoHCom.NboundS    '中間節点を追加
+        If NboundS > 0 Then nqz = nqz + n1 * NboundS    '中間節点を追加
         If nqz > 0 Then                                                   'nqz:拘束指定数
             '--------------------------------------------------------サーフェス条件をNfixに展開
-            ReDim mp(nqz), RFix(nqz, AnIsoHCom.Ndim), Rbcod(nqz, AnIsoHCom.Ndim)
+            ReDim mp(nqz), RFix(nqz, Ndim), Rbcod(nqz, Ndim)
             i = 0
-            If AnIsoHCom.NboundP > 0 Then
-                For j = 1 To AnIsoHCom.NboundP
-                    i = i + 1 : mp(i) = AnIsoHCom.NrestP(j)
+            If NboundP > 0 Then
+                For j = 1 To NboundP
+                    i = i + 1 : mp(i) = NrestP(j)
                     '---------------------------------３軸方向の固定コードチェック
-                    For n = 1 To AnIsoHCom.Ndim
-                        RFix(i, n) = AnIsoHCom.JdirectP(j, n)
-                        Rbcod(i, n) = AnIsoHCom.VdirectP(j, n)
+                    For n = 1 To Ndim
+                        RFix(i, n) = JdirectP(j, n)
+                        Rbcod(i, n) = VdirectP(j, n)
                     Next n
                 Next j
             End If
-            If AnIsoHCom.NboundS > 0 Then
+            If NboundS > 0 Then
                 ReDim nqq(8)
-                For [is] = 1 To AnIsoHCom.NboundS
-                    ie = AnIsoHCom.KBsurf([is], 1) : ij = AnIsoHCom.KBsurf([is], 2)
+                For [is] = 1 To NboundS
+                    ie = KBsurf([is], 1) : ij = KBsurf([is], 2)
                     '---------------------------------------
-                    If AnIsoHCom.KindElem = 0 Then
-                        Call AnIsoHCom.SurfaceSet(ie, ij, nqq)
+                    If KindElem = 0 Then
+                        Call SurfaceSet(ie, ij, nqq)
                     End If
                     For j = 1 To n1
                         i = i + 1 : mp(i) = nqq(j)
-                        For n = 1 To AnIsoHCom.Ndim
-                            RFix(i, n) = AnIsoHCom.JdirectS([is], n)
-                            Rbcod(i, n) = AnIsoHCom.VdirectS([is], n)
+                        For n = 1 To Ndim
+                            RFix(i, n) = JdirectS([is], n)
+                            Rbcod(i, n) = VdirectS([is], n)
                         Next n
                     Next j
                 Next [is]
@@ -836,7 +836,7 @@ Public Class AnIsoHCal5
                 ni = j + 1
                 For n = ni To nqz
                     If mp(j) = mp(n) Then
-                        For ig = 1 To AnIsoHCom.Ndim
+                        For ig = 1 To Ndim
                             If RFix(n, ig) > 0 Then
                                 ' When a node is constrained twice, a later entry that fixes a
                                 ' direction wins if the earlier one leaves it free or gives a
@@ -856,7 +856,7 @@ Public Class AnIsoHCal5
             For i = 1 To nqz
                 If mp(i) > 0 Then Nbound = Nbound + 1
             Next i
-            ReDim Nrest(Nbound), Jdirect(Nbound, AnIsoHCom.Ndim), Vdirect(Nbound, AnIsoHCom.Ndim)
+            ReDim Nrest(Nbound), Jdirect(Nbound, Ndim), Vdirect(Nbound, Ndim)
             '---------------------------------------
             For j = 1 To Nbound
                 nd = 0
@@ -871,7 +871,7 @@ Public Class AnIsoHCal5
                 Next n
                 '-------------------------------------Iは第１拘束境界点を示す
                 Nrest(j) = mp(i)
-                For n = 1 To AnIsoHCom.Ndim
+                For n = 1 To Ndim
                     Jdirect(j, n) = RFix(i, n) : Vdirect(j, n) = Rbcod(i, n)
                 Next n
                 mp(i) = 0
@@ -881,7 +881,7 @@ Public Class AnIsoHCal5
         ReDim mp(Nbound) : NBvar = 0
         For j = 1 To Nbound
             mp(j) = 1
-            For n = 1 To AnIsoHCom.Ndim
+            For n = 1 To Ndim
                 '拘束点の固定方向のコードをカウント
                 If Jdirect(j, n) <> 0 Then NBvar = NBvar + 1
             Next n
@@ -895,14 +895,14 @@ Public Class AnIsoHCal5
             For n = 1 To Nbound                              '小さいコードのものを取り出し拘束変位の数値を
                 If mp(n) > 0 Then                            'KBfix(i),VBfix(i)に設定する。
                     If nd = 0 Then
-                        i = n : nm = AnIsoHCom.Kcomp(Nrest(n)) : nd = 1
-                    ElseIf AnIsoHCom.Kcomp(Nrest(n)) < nm Then
-                        i = n : nm = AnIsoHCom.Kcomp(Nrest(n))
+                        i = n : nm = Kcomp(Nrest(n)) : nd = 1
+                    ElseIf Kcomp(Nrest(n)) < nm Then
+                        i = n : nm = Kcomp(Nrest(n))
                     End If
                 End If
             Next n
-            nm = AnIsoHCom.Ndim * (nm - 1)
-            For n = 1 To AnIsoHCom.Ndim
+            nm = Ndim * (nm - 1)
+            For n = 1 To Ndim
                 If Jdirect(i, n) <> 0 Then
                     nk = nk + 1 : KBfix(nk) = nm + n : VBfix(nk) = Vdirect(i, n)    '固定番号をKBfixに格納
                 End If
@@ -910,32 +910,32 @@ Public Class AnIsoHCal5
             mp(i) = 0
         Next j
         '-------------------------------------------------------係数マトリックスEEf,{f}を設定
-        ReDim Lcomp(AnIsoHCom.Nall)
-        For j = 1 To AnIsoHCom.Nall : Lcomp(j) = 1 : Next j
+        ReDim Lcomp(Nall)
+        For j = 1 To Nall : Lcomp(j) = 1 : Next j
         ' Only dofs fixed at zero leave the system. Dofs with a nonzero value keep an equation and
         ' are handled by RestCond. Merging left one entry per node, so no dof is counted twice in
         ' nc.
         nc = 0 : For j = 1 To NBvar : If VBfix(j) = 0.0 Then nc = nc + 1 : Lcomp(KBfix(j)) = 0
-        Next j : Neff = AnIsoHCom.Nall - nc                  '拘束境界点での強制変位が０の場合拘束点を除く
-        ReDim Tf(Neff), Fload(AnIsoHCom.Nall)
+        Next j : Neff = Nall - nc                  '拘束境界点での強制変位が０の場合拘束点を除く
+        ReDim Tf(Neff), Fload(Nall)
         n = 0
         ' Kept dofs become equations 1..Neff in dof order; removed ones keep Lcomp 0.
-        For j = 1 To AnIsoHCom.Nall
+        For j = 1 To Nall
             If Lcomp(j) > 0 Then
                 n = n + 1 : Lcomp(j) = n
             End If
         Next j
         '------------------------------------積分点位置、重み係数の割り当て
-        AnIsoHCom.PosGaus(3) = 0.7745967 : AnIsoHCom.PosGaus(1) = -AnIsoHCom.PosGaus(3)
-        AnIsoHCom.PosGaus(2) = 0.0
-        AnIsoHCom.WeightG(1) = 0.5555556 : AnIsoHCom.WeightG(3) = AnIsoHCom.WeightG(1)
-        AnIsoHCom.WeightG(2) = 0.8888889
+        PosGaus(3) = 0.7745967 : PosGaus(1) = -PosGaus(3)
+        PosGaus(2) = 0.0
+        WeightG(1) = 0.5555556 : WeightG(3) = WeightG(1)
+        WeightG(2) = 0.8888889
         ' FLoadSet assigns rather than adds, so it must run before the other load routines or it
         ' would overwrite their contributions.
-        If AnIsoHCom.Nforce > 0 Then Call FLoadSet()
-        If AnIsoHCom.NforceA > 0 Then Call FALoadSet()
-        If AnIsoHCom.Nsurf > 0 Then Call HLoadSet()
-        If AnIsoHCom.KindGrav > 0 Or AnIsoHCom.KindRevF > 0 Then Call GLoadSet()
+        If Nforce > 0 Then Call FLoadSet()
+        If NforceA > 0 Then Call FALoadSet()
+        If Nsurf > 0 Then Call HLoadSet()
+        If KindGrav > 0 Or KindRevF > 0 Then Call GLoadSet()
     End Sub
     ''' <summary>
     ''' Builds the skyline index. Column heights come from the lowest-coded node sharing an element
@@ -947,14 +947,14 @@ Public Class AnIsoHCal5
         Dim ir, iradd, mi, mj, mk, nd, nmd, nq, nSP As Integer
         Dim mp() As Integer
         '-------------------------------------------------------スカイライン情報を設定
-        ReDim mp(AnIsoHCom.Npoint), Idiag(Neff)
-        If AnIsoHCom.KindElem = 0 Then ms = 20
+        ReDim mp(Npoint), Idiag(Neff)
+        If KindElem = 0 Then ms = 20
         '-------------------------------------------------------スカイライン情報を設定
         itf = 0
-        For k = 1 To AnIsoHCom.Npoint
+        For k = 1 To Npoint
             nd = 0
-            mf = AnIsoHCom.Ndim * (k - 1)
-            For i = 1 To AnIsoHCom.Ndim
+            mf = Ndim * (k - 1)
+            For i = 1 To Ndim
                 If Lcomp(mf + i) > 0 Then nd = 1 : Exit For
             Next i
             If nd > 0 Then
@@ -962,15 +962,15 @@ Public Class AnIsoHCal5
                 For n = 1 To k
                     mp(n) = 0
                 Next n
-                i = AnIsoHCom.KRcomp(k)
-                For ie = 1 To AnIsoHCom.Nelem
+                i = KRcomp(k)
+                For ie = 1 To Nelem
                     nd = 0
                     For j = 1 To ms
-                        If AnIsoHCom.NNelem(ie, j) = i Then nd = 1 : Exit For
+                        If NNelem(ie, j) = i Then nd = 1 : Exit For
                     Next j
                     If nd > 0 Then
                         For n = 1 To ms
-                            nmd = AnIsoHCom.Kcomp(AnIsoHCom.NNelem(ie, n))
+                            nmd = Kcomp(NNelem(ie, n))
                             ' Codes above k belong to later columns and would lie below the
                             ' diagonal.
                             If nmd <= k Then mp(nmd) = 1
@@ -978,13 +978,13 @@ Public Class AnIsoHCal5
                     End If
                 Next ie
                 '----------------------------------------------バネ要素
-                If AnIsoHCom.Nspring > 0 Then
-                    For nSP = 1 To AnIsoHCom.Nspring
-                        mi = AnIsoHCom.KPspring(nSP, 1) : mj = AnIsoHCom.KPspring(nSP, 2)
+                If Nspring > 0 Then
+                    For nSP = 1 To Nspring
+                        mi = KPspring(nSP, 1) : mj = KPspring(nSP, 2)
                         If mi = i Then
-                            If mj > 0 Then nmd = AnIsoHCom.Kcomp(mj) : If nmd <= k Then mp(nmd) = 1
+                            If mj > 0 Then nmd = Kcomp(mj) : If nmd <= k Then mp(nmd) = 1
                         ElseIf mj = i Then
-                            nmd = AnIsoHCom.Kcomp(mi) : If nmd <= k Then mp(nmd) = 1
+                            nmd = Kcomp(mi) : If nmd <= k Then mp(nmd) = 1
                         End If
                     Next nSP
                 End If
@@ -997,14 +997,14 @@ Public Class AnIsoHCal5
                 ' The column starts at the first free equation of node ir or later. Dofs fixed at
                 ' zero have no equation and take no space.
                 For j = ir To k
-                    mh = AnIsoHCom.Ndim * (j - 1)
-                    For i = 1 To AnIsoHCom.Ndim
+                    mh = Ndim * (j - 1)
+                    For i = 1 To Ndim
                         If Lcomp(mh + i) > 0 Then iradd = Lcomp(mh + i) : Exit For
                     Next i
                     If iradd > 0 Then Exit For
                 Next j
-                mh = AnIsoHCom.Ndim * (k - 1)
-                For i = 1 To AnIsoHCom.Ndim
+                mh = Ndim * (k - 1)
+                For i = 1 To Ndim
                     mf = Lcomp(mh + i)
                     If mf > 0 Then
                         ' The column runs from row iradd down to the diagonal. Example: iradd = 4
@@ -1036,13 +1036,13 @@ Public Class AnIsoHCal5
         Dim myBrush As New System.Drawing.SolidBrush(Drawing.Color.Black)
         '--------------------------------------------------------初期応力の荷重計算
         zb = "" : za = "初期応力の荷重計算  "
-        AnIsoHCom.TimCal(1, zb) : za = za & zb
+        TimCal(1, zb) : za = za & zb
         Gp.Clear(Drawing.Color.White)
         Gp.DrawString(za, NewFont, myBrush, 1, 1)
         ndef = 0
         Application.DoEvents()
         kp = 0
-        For ie = 1 To AnIsoHCom.Nelem
+        For ie = 1 To Nelem
             ElemMatrix(ie, -1, ndef, mh)
             ' Messages are pumped every 100 elements to keep the window responsive.
             If kp < 99 Then kp = kp + 1 Else Application.DoEvents() : kp = 0
@@ -1069,11 +1069,11 @@ Public Class AnIsoHCal5
         Gp.Dispose()
     End Sub
     Private Sub ResFile1U()
-        SwK = New IO.StreamWriter(AnIsoHCom.Fy)
+        SwK = New IO.StreamWriter(Fy)
         SwK.WriteLine("＜＜異方性3D熱応力解析の計算結果＞＞")
-        SwK.WriteLine(AnIsoHCom.Title)
+        SwK.WriteLine(Title)
         Dim a As String
-        a = "［入力データファイル］," & AnIsoHCom.Fm
+        a = "［入力データファイル］," & Fm
         SwK.WriteLine(a)
         SwK.WriteLine("-----------------------------------------------")
     End Sub
@@ -1098,8 +1098,8 @@ Public Class AnIsoHCal5
         SwK.WriteLine("＊＊ 変位の出力 ＊＊")
         SwK.WriteLine("＜節点番号、δX、δY、δZ＞")
         '-----------------------------
-        For nx = 1 To AnIsoHCom.Npoint
-            mf = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(nx) - 1)
+        For nx = 1 To Npoint
+            mf = Ndim * (Kcomp(nx) - 1)
             For ij = 1 To 3
                 tr(ij) = Tf(Lcomp(mf + ij))
                 If Math.Abs(tr(ij)) > Math.Abs(DispMax(ij)) _
@@ -1118,10 +1118,10 @@ Public Class AnIsoHCal5
         SwK.WriteLine(b1)
         SwK.WriteLine("＜最大値データ＞")
         SwK.WriteLine(c1)
-        AnIsoHCom.CalcRes = "＜最大値データ＞" & AnIsoHCom.Cr & c1
+        CalcRes = "＜最大値データ＞" & Cr & c1
         b1 = "変数項目、  最大値、        節点番号"
         SwK.WriteLine(b1)
-        AnIsoHCom.CalcRes = AnIsoHCom.CalcRes & AnIsoHCom.Cr & b1
+        CalcRes = CalcRes & Cr & b1
         '-------------
         For ik = 1 To 3
             Select Case ik
@@ -1133,7 +1133,7 @@ Public Class AnIsoHCal5
             a1 = b1 & Space(10 - Len(b1)) & Str(DispMax(ik)) & ",  "
             a1 = a1 & Space(30 - Len(a1)) & Str(KDispMax(ik))
             SwK.WriteLine(a1)
-            AnIsoHCom.CalcRes = AnIsoHCom.CalcRes & AnIsoHCom.Cr & a1
+            CalcRes = CalcRes & Cr & a1
         Next ik
         '-------------
         For ik = 1 To 10
@@ -1153,7 +1153,7 @@ Public Class AnIsoHCal5
             a1 = b1 & Space(10 - Len(b1)) & Str(StMax(ik)) & ",  "
             a1 = a1 & Space(30 - Len(a1)) & Str(KStMax(ik))
             SwK.WriteLine(a1)
-            AnIsoHCom.CalcRes = AnIsoHCom.CalcRes & AnIsoHCom.Cr & a1
+            CalcRes = CalcRes & Cr & a1
         Next ik
         '-------------
     End Sub
@@ -1212,13 +1212,13 @@ Public Class AnIsoHCal5
         Dim dtx As System.DateTime, btm0 As Single, btm1 As Single
         Dim za, tt As String
         tt = "" : za = "ｿﾙﾊﾞｰ1 計算中   "
-        AnIsoHCom.TimCal(1, tt) : za = za & tt
+        TimCal(1, tt) : za = za & tt
         Gp.Clear(Drawing.Color.White)
         Gp.DrawString(za, NewFont, myBrush, 1, 1)
         '-----------------------------
         cray = 0.8 : rmark = Neff / 10 - 0.001
         rupd = rmark : nm = 0
-        dtx = Now : btm0 = TimeLap(AnIsoHCom.Timst, dtx)
+        dtx = Now : btm0 = TimeLap(Timst, dtx)
         Application.DoEvents()
         ir = 0
         ' Column 1 holds only its diagonal, which is already d_1, so factoring starts at column 2.
@@ -1241,7 +1241,7 @@ Public Class AnIsoHCal5
                 If j = k Then iv = nd + k : Tk(iv) = Tk(iv) - trf Else ncp = Idiag(j) : Tk(ij) = (Tk(ij) - trf) / Tk(ncp)
             Next j
             rupd = rupd - 1 : If rupd <= 0 Then
-                za = "ｿﾙﾊﾞｰ1  k=" & Str(ic) & "  " : AnIsoHCom.TimCal(1, tt) : za = za & tt
+                za = "ｿﾙﾊﾞｰ1  k=" & Str(ic) & "  " : TimCal(1, tt) : za = za & tt
                 Gp.Clear(Drawing.Color.White) : Gp.DrawString(za, NewFont, myBrush, 1, 1)
                 cray = cray - 0.06
                 ndisp = 1 - cray : nf = Fw1 : rpos = cray * Fw1 + ndisp * Fw2
@@ -1249,7 +1249,7 @@ Public Class AnIsoHCal5
                 ' The first update gives no time estimate. At the second, cray = 0.68 and ndisp =
                 ' 0.32, so the remaining time is elapsed × 0.68 / 0.09.
                 If nm > 0 And nm < 9 Then
-                    dtx = Now : btm1 = TimeLap(AnIsoHCom.Timst, dtx)
+                    dtx = Now : btm1 = TimeLap(Timst, dtx)
                     btm1 = btm1 - btm0
                     ReqTime(ndisp - 0.23, cray, btm1)                 '残り時間
                 End If
@@ -1273,7 +1273,7 @@ Public Class AnIsoHCal5
         Dim tx As System.DateTime
         Dim za, tt As String
         tt = "" : za = "ｿﾙﾊﾞｰ2 計算中   "
-        AnIsoHCom.TimCal(1, tt) : za = za & tt
+        TimCal(1, tt) : za = za & tt
         Gp.Clear(Drawing.Color.White)
         Gp.DrawString(za, NewFont, myBrush, 1, 1)
         Application.DoEvents()
@@ -1324,32 +1324,32 @@ Public Class AnIsoHCal5
         Dim xw As Single
         Dim Rcbuf2(3), Rcbuf(3), Rrbuf(3), Rpmat(3), R2mat(3) As Single, Rbuf(3) As Single
         '-----------------------------------------------------------------スプリング要素処理
-        For i = 1 To AnIsoHCom.Nspring
-            If AnIsoHCom.KPspring(i, 2) = 0 Then
+        For i = 1 To Nspring
+            If KPspring(i, 2) = 0 Then
                 '----------------------------------------------------地面バネ処理
-                n2 = AnIsoHCom.KPspring(i, 1)
-                mcode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(n2) - 1)
+                n2 = KPspring(i, 1)
+                mcode = Ndim * (Kcomp(n2) - 1)
                 '------------------------------------------------------------ Fi:指定力荷重
                 For j = 1 To 3
                     mcode = mcode + 1 : If Lcomp(mcode) > 0 Then
-                        n1 = Idiag(Lcomp(mcode)) : Tk(n1) = Tk(n1) - AnIsoHCom.Cspring(i, j)
-                        Tf(Lcomp(mcode)) = Tf(Lcomp(mcode)) + AnIsoHCom.Fspring(i, j)
+                        n1 = Idiag(Lcomp(mcode)) : Tk(n1) = Tk(n1) - Cspring(i, j)
+                        Tf(Lcomp(mcode)) = Tf(Lcomp(mcode)) + Fspring(i, j)
                     End If
                 Next j                              '-------------------------------------
             Else
-                n1 = AnIsoHCom.KPspring(i, 1) : n2 = AnIsoHCom.KPspring(i, 2)
+                n1 = KPspring(i, 1) : n2 = KPspring(i, 2)
                 '------------------------------------------------------------- Ka:A方向の剛性
-                Rpmat(1) = AnIsoHCom.XData(n1)
-                Rpmat(2) = AnIsoHCom.YData(n1) : Rpmat(3) = AnIsoHCom.ZData(n1)
-                R2mat(1) = AnIsoHCom.XData(n2)
-                R2mat(2) = AnIsoHCom.YData(n2) : R2mat(3) = AnIsoHCom.ZData(n2)
-                Call AnIsoHCom.CosCalc2(Rpmat, R2mat, Rcbuf)
+                Rpmat(1) = XData(n1)
+                Rpmat(2) = YData(n1) : Rpmat(3) = ZData(n1)
+                R2mat(1) = XData(n2)
+                R2mat(2) = YData(n2) : R2mat(3) = ZData(n2)
+                Call CosCalc2(Rpmat, R2mat, Rcbuf)
                 For mi = 1 To 3
-                    Rrbuf(mi) = AnIsoHCom.Cspring(i, 1) * Rcbuf(mi) '方向余弦をかける
-                    Rbuf(mi) = AnIsoHCom.Fspring(i, 1) * Rcbuf(mi)
+                    Rrbuf(mi) = Cspring(i, 1) * Rcbuf(mi) '方向余弦をかける
+                    Rbuf(mi) = Fspring(i, 1) * Rcbuf(mi)
                 Next mi
-                mk = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(n1) - 1)
-                mh = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(n2) - 1)
+                mk = Ndim * (Kcomp(n1) - 1)
+                mh = Ndim * (Kcomp(n2) - 1)
                 ' Fspring is applied with opposite signs at the two ends.
                 For j = 1 To 2
                     If j = 1 Then
@@ -1401,11 +1401,11 @@ Public Class AnIsoHCal5
     Private Sub Store()
         Dim i, j, ia, ib, ja, jb As Integer
         '-------------------------------------------------------要素剛性マトリックスの作成
-        For i = 1 To AnIsoHCom.Nvar
-            ia = AnIsoHCom.NPrefer(i)
+        For i = 1 To Nvar
+            ia = NPrefer(i)
             If ia > 0 Then
-                For j = i To AnIsoHCom.Nvar
-                    ja = AnIsoHCom.NPrefer(j)
+                For j = i To Nvar
+                    ja = NPrefer(j)
                     If ja > 0 Then
                         If ia > ja Then jb = Idiag(ia) - ia + ja Else jb = Idiag(ja) - ja + ia
                         Tk(jb) = Tk(jb) + Ek(i, j)
@@ -1426,34 +1426,34 @@ Public Class AnIsoHCal5
         Dim myBrush As New System.Drawing.SolidBrush(Drawing.Color.Black)
         '--------------------------------------------------------応力計算
         zb = "" : za = "応力 計算中   "
-        AnIsoHCom.TimCal(1, zb) : za = za & zb
+        TimCal(1, zb) : za = za & zb
         Gp.Clear(Drawing.Color.White)
         Gp.DrawString(za, NewFont, myBrush, 1, 1)
         Dim i, ie, ip, k, nn, nm, kip, ib, kp, [in] As Integer
         Dim n1 As Integer, n2 As Integer
         Dim body, ndef, mcode As Integer, n As Integer
         Dim rovrva, trf, sigx, sigy, sigz, tauxy, tauyz, tauzx As Double
-        If AnIsoHCom.KindElem = 0 Then
+        If KindElem = 0 Then
             n1 = 27 : n2 = 20    '節点内挿関数
-            AnIsoHCom.TrSet(Tr)
+            TrSet(Tr)
         End If
-        body = 1 : ndef = 0 : For ib = 1 To AnIsoHCom.Nmat
+        body = 1 : ndef = 0 : For ib = 1 To Nmat
             ' ib is at least 1, so resetting kip to 0 forces D to be rebuilt for the material's
             ' first element.
-            kip = 0 : If AnIsoHCom.Nmat > 1 Then
+            kip = 0 : If Nmat > 1 Then
                 SwK.WriteLine("----------------------------------------------")
                 za = "材料番号," & Str(ib) : SwK.WriteLine(za)
             End If
-            For ip = 1 To AnIsoHCom.Npoint : Nw(ip) = 0 : For [in] = 1 To AnIsoHCom.Nstress : Tp(ip, [in]) = 0.0 : Next [in] : Next ip
+            For ip = 1 To Npoint : Nw(ip) = 0 : For [in] = 1 To Nstress : Tp(ip, [in]) = 0.0 : Next [in] : Next ip
             '-------------------------------------ｉ要素に対するNv個の連立方程式を解く
             Application.DoEvents()
-            kp = 0 : For ie = 1 To AnIsoHCom.Nelem
-                If AnIsoHCom.NumMat(ie) = ib Then
+            kp = 0 : For ie = 1 To Nelem
+                If NumMat(ie) = ib Then
                     nn = 0
                     For i = 1 To n2
-                        nm = AnIsoHCom.NNelem(ie, i)                  '主要節点のコード番号
-                        mcode = AnIsoHCom.Ndim * (AnIsoHCom.Kcomp(nm) - 1)
-                        For n = 1 To AnIsoHCom.Ndim
+                        nm = NNelem(ie, i)                  '主要節点のコード番号
+                        mcode = Ndim * (Kcomp(nm) - 1)
+                        For n = 1 To Ndim
                             ' Eu must be filled before ElemMatrix, because its stress branch reads
                             ' it.
                             nn = nn + 1 : mcode = mcode + 1 : Eu(nn) = Tf(Lcomp(mcode))
@@ -1462,18 +1462,18 @@ Public Class AnIsoHCal5
                     ElemMatrix(ie, body, kip, mh)
                     '-------------------------------------------------------------------------------------- dBを設定Sgaus, dBB設定Spoint
                     For i = 1 To n2
-                        For n = 1 To AnIsoHCom.Nstress : Spoint(i, n) = 0.0 : Next n
+                        For n = 1 To Nstress : Spoint(i, n) = 0.0 : Next n
                         For n = 1 To n1
                             rovrva = Tr(i, n)
-                            For k = 1 To AnIsoHCom.Nstress
+                            For k = 1 To Nstress
                                 Spoint(i, k) = Spoint(i, k) + rovrva * Sgaus(n, k)
                             Next k
                         Next n
                     Next i
                     '-------------------------------------------------------------------------------------- 応力の集計
                     For i = 1 To n2
-                        nm = AnIsoHCom.Kcomp(AnIsoHCom.NNelem(ie, i))
-                        Nw(nm) = Nw(nm) + 1 : For k = 1 To AnIsoHCom.Nstress : Tp(nm, k) = Tp(nm, k) + Spoint(i, k) : Next k
+                        nm = Kcomp(NNelem(ie, i))
+                        Nw(nm) = Nw(nm) + 1 : For k = 1 To Nstress : Tp(nm, k) = Tp(nm, k) + Spoint(i, k) : Next k
                     Next i
                 End If
                 If kp < 99 Then kp = kp + 1 Else Application.DoEvents() : kp = 0
@@ -1483,8 +1483,8 @@ Public Class AnIsoHCal5
             za = za & "σmax、σmin、τmax、σmises＞"
             SwK.WriteLine("-----------------------------------------------")
             SwK.WriteLine("＊＊ 節点応力の出力 ＊＊") : SwK.WriteLine(za)
-            Application.DoEvents() : kp = 0 : For ip = 1 To AnIsoHCom.Npoint
-                kip = AnIsoHCom.Kcomp(ip)
+            Application.DoEvents() : kp = 0 : For ip = 1 To Npoint
+                kip = Kcomp(ip)
                 ' Nodes not in any element of this material are skipped.
                 If Nw(kip) > 0 Then
                     sigx = Tp(kip, 1) / Nw(kip) : sigy = Tp(kip, 2) / Nw(kip) : sigz = Tp(kip, 3) / Nw(kip)
@@ -1602,7 +1602,7 @@ Public Class AnIsoHCal5
         ' Show makes the form visible before the long run. Drawing done through CreateGraphics is
         ' not restored on repaint.
         Me.Show() : zb = ""
-        Call AnIsoHCom.TimCal(0, zb)
+        Call TimCal(0, zb)
         '----------------------------------------------------------計算時間表示
         Label1.Text = "計算実施中！" : Label2.Text = "しばらくお待ちください。"
         Label3.Text = "" : Fw1 = 0.0 : Fw2 = 100.0
@@ -1610,16 +1610,16 @@ Public Class AnIsoHCal5
         Call ResFile1U()
         '-----------------------------
         za = "初期設定処理  "
-        Call AnIsoHCom.TimCal(1, zb) : za = za & zb
+        Call TimCal(1, zb) : za = za & zb
         Gp.Clear(Drawing.Color.White) : Gp.DrawString(za, NewFont, myBrush, 1, 1)
-        Dim X(AnIsoHCom.Npoint) As Single, Y(AnIsoHCom.Npoint) As Single, Z(AnIsoHCom.Npoint) As Single
-        Call AnIsoHCom.AxisValueTreat(X, Y, Z)
-        ReDim AnIsoHCom.Kcomp(AnIsoHCom.Npoint), AnIsoHCom.KRcomp(AnIsoHCom.Npoint)
+        Dim X(Npoint) As Single, Y(Npoint) As Single, Z(Npoint) As Single
+        Call AxisValueTreat(X, Y, Z)
+        ReDim Kcomp(Npoint), KRcomp(Npoint)
         ' Numbering starts as the identity. The mb returned by PnumImproveNew is the band limit
         ' used in RestCond and Solver2.
-        For ie = 1 To AnIsoHCom.Npoint : AnIsoHCom.Kcomp(ie) = ie : Next ie ' コード番号設定
-        Call AnIsoHCom.BandWidth2(nmax, AnIsoHCom.Kcomp)
-        Call AnIsoHCom.PnumImproveNew(mb, nmax, X, Y, Z)
+        For ie = 1 To Npoint : Kcomp(ie) = ie : Next ie ' コード番号設定
+        Call BandWidth2(nmax, Kcomp)
+        Call PnumImproveNew(mb, nmax, X, Y, Z)
         '----------------------------------------------------------------
         X = Nothing : Y = Nothing : Z = Nothing
         Application.DoEvents()
@@ -1632,9 +1632,9 @@ Public Class AnIsoHCal5
         Call InitStrain(mb)
         nsum = 0 : ncheck = 0
         Application.DoEvents() : n = 0
-        For ie = 1 To AnIsoHCom.Nelem
+        For ie = 1 To Nelem
             za = "要素" & Str(ie) & "   "
-            Call AnIsoHCom.TimCal(1, zb)
+            Call TimCal(1, zb)
             za = za & zb
             Gp.Clear(Drawing.Color.White)
             Gp.DrawString(za, NewFont, myBrush, 1, 1)
@@ -1645,7 +1645,7 @@ Public Class AnIsoHCal5
             If n < 99 Then n = n + 1 Else Application.DoEvents() : n = 0
         Next ie
         ' SpringSet adds into the assembled matrix, so it follows Store.
-        If AnIsoHCom.Nspring > 0 Then Call SpringSet()          'バネ要素
+        If Nspring > 0 Then Call SpringSet()          'バネ要素
         ' With Fw1 = 0 and Fw2 = 100, the bar shows 20 percent.
         fmin = Fw1 : cr = 0.8 * Fw1 + 0.2 * Fw2 : ProgressBar1.Value = 100 * cr / Fw2
         For k = 1 To NBvar
@@ -1660,24 +1660,24 @@ Public Class AnIsoHCal5
         Application.DoEvents() : fmin = Fw1 : cr = 0.2 * Fw1 + 0.8 * Fw2
         ProgressBar1.Value = 100 * cr / Fw2
         '-------------------------------------------------残り時間計算
-        dtx = Now : btm1 = TimeLap(AnIsoHCom.Timst, dtx) : Call ReqTime(0.8, 0.2, btm1)
+        dtx = Now : btm1 = TimeLap(Timst, dtx) : Call ReqTime(0.8, 0.2, btm1)
         Call ResFile3()           '計算結果を出力
         Application.DoEvents() : Call StressCalc(mb)            '応力計算
         Application.DoEvents() : Call BForceCalc()           '内力計算
         Application.DoEvents()
         '------------------------------------------------------YobiFileへCalcResを出力
         Call ResFile4()
-        ProgressBar1.Value = 100 : Call AnIsoHCom.TimCal(1, zb)
-        tbuf = Int(AnIsoHCom.FreeMemoryGet() / 1000)       '1MB=1000KB
+        ProgressBar1.Value = 100 : Call TimCal(1, zb)
+        tbuf = Int(FreeMemoryGet() / 1000)       '1MB=1000KB
         za = "END   " & zb & "   " & Str(tbuf) & "MB free" : SwK.WriteLine(za) : SwK.Close()
         Label1.Text = "計算終了！" : Label2.Text = "計算結果をファイルへ出力しました。" : Label3.Text = za
         za = "計算が終了しました。"
         Me.BringToFront()
         ' In batch mode no dialog is shown; Kfinish = 1 is set instead.
-        If AnIsoHCom.KindBatch = 0 Then
-            za = za & vbCrLf & AnIsoHCom.CalcRes : MsgBox(za, MsgBoxStyle.OkOnly, "計算確認")
+        If KindBatch = 0 Then
+            za = za & vbCrLf & CalcRes : MsgBox(za, MsgBoxStyle.OkOnly, "計算確認")
         Else
-            AnIsoHCom.Kfinish = 1
+            Kfinish = 1
         End If
         Gp.Dispose()
         Me.Close()

@@ -61,12 +61,12 @@ Public Class AnIsoHCal4
         Dim Fa(Ndim) As Single
         Dim Fb As Single, Fc(Nvar) As Single
         Dim Td(Nvar) As Single
-        Dim [CStr] As String
+        Dim Stra As String
 
-        [CStr] = "＜節点番号、Ｆx、Ｆy、Ｆz＞"
+        Stra = "＜節点番号、Ｆx、Ｆy、Ｆz＞"
         SwK.WriteLine("-----------------------------------------------")
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
-        SwK.WriteLine([CStr])
+        SwK.WriteLine(Stra)
 
         If (KindElem = 0) Then Ndm = 20
 
@@ -125,14 +125,14 @@ Public Class AnIsoHCal4
                 End If
             Next
 
-            [CStr] = Str$(IP)
+            Stra = Str$(IP)
             For I = 1 To Ndim
                 Fa(I) = Fa(I) - Fload(Ndim * (Kcomp(IP) - 1) + I)
                 ' Directions that are not restrained are printed as 0.
                 If (Jdirect(J, I) = 0) Then Fa(I) = 0.0#
-                [CStr] = [CStr] & ",  " & Str$(Fa(I))
+                Stra = Stra & ",  " & Str$(Fa(I))
             Next
-            SwK.WriteLine([CStr])
+            SwK.WriteLine(Stra)
         Next
 
     End Sub

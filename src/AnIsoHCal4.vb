@@ -433,9 +433,9 @@ Public Class AnIsoHCal4
 
         For j = 1 To NM
             i = NNelem(IE, j)
-            Xe(j) = Xdata(i)
-            Ye(j) = Ydata(i)
-            Ze(j) = Zdata(i)
+            XE(j) = Xdata(i)
+            YE(j) = Ydata(i)
+            ZE(j) = Zdata(i)
 
             If (KindTemp = 0) Then
                 TempE(j) = Temp(i)        '絶対温度
@@ -537,9 +537,9 @@ Public Class AnIsoHCal4
         Next
         For j1 = 1 To NM
             i1 = NNelem(IE, j1)
-            Xe(j1) = Xdata(i1)
-            Ye(j1) = Ydata(i1)
-            Ze(j1) = Zdata(i1)
+            XE(j1) = Xdata(i1)
+            YE(j1) = Ydata(i1)
+            ZE(j1) = Zdata(i1)
         Next
         If (KindElem = 0) Then
             Call CoeffMatrix2(IE)
@@ -700,9 +700,9 @@ Public Class AnIsoHCal4
             For Li = 1 To Ndm
                 Shapex(Li) = 0.0#
                 J = NNelem(I, Li)
-                Xe(Li) = Xdata(J)
-                Ye(Li) = Ydata(J)
-                Ze(Li) = Zdata(J)
+                XE(Li) = Xdata(J)
+                YE(Li) = Ydata(J)
+                ZE(Li) = Zdata(J)
             Next
 
             V0s = 0.0#
@@ -828,9 +828,9 @@ Public Class AnIsoHCal4
             End If
             For K = 1 To Ndm2
                 L = NNelem(J, K)
-                Xe(K) = Xdata(L)
-                Ye(K) = Ydata(L)
-                Ze(K) = Zdata(L)
+                XE(K) = Xdata(L)
+                YE(K) = Ydata(L)
+                ZE(K) = Zdata(L)
             Next
             Xc = 0.0#
             Yc = 0.0#

@@ -1339,10 +1339,10 @@ Public Class AnIsoHCal5
             Else
                 n1 = KPspring(i, 1) : n2 = KPspring(i, 2)
                 '------------------------------------------------------------- Ka:A方向の剛性
-                Rpmat(1) = XData(n1)
-                Rpmat(2) = YData(n1) : Rpmat(3) = ZData(n1)
-                R2mat(1) = XData(n2)
-                R2mat(2) = YData(n2) : R2mat(3) = ZData(n2)
+                Rpmat(1) = Xdata(n1)
+                Rpmat(2) = Ydata(n1) : Rpmat(3) = Zdata(n1)
+                R2mat(1) = Xdata(n2)
+                R2mat(2) = Ydata(n2) : R2mat(3) = Zdata(n2)
                 Call CosCalc2(Rpmat, R2mat, Rcbuf)
                 For mi = 1 To 3
                     Rrbuf(mi) = Cspring(i, 1) * Rcbuf(mi) '方向余弦をかける

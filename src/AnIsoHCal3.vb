@@ -783,7 +783,7 @@ labelS:
         If KindRevF > 0 Then
             iplane = 1
             ' ω = 2π·RevPS.
-            nvrot = 6.283185F * RevPS
+            nvrot = Dpai * RevPS
             wv2 = nvrot * nvrot
         End If
         k = 0

@@ -687,7 +687,7 @@ Public Class AnIsoHCal4
             ' Nrev stays 0 unless a rotating body is set and is passed to JacobElem as its stage
             ' argument. XG, YG, ZG are read only in that case.
             Nrev = 1
-            Vf = 6.283185! * RevPS
+            Vf = Dpai * RevPS
             Vwt = Vf * Vf
         End If
         NumMaterial = 0

@@ -582,7 +582,7 @@ Public Class AnIsoHCal5
             ml = 1
             ' grav is the angular speed 2π × RevPS. The force per unit mass is ω² times the
             ' distance from the axis.
-            grav = 6.283185F * RevPS
+            grav = Dpai * RevPS
             ome2 = grav * grav
         End If
         mb = 0

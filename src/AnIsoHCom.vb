@@ -1465,7 +1465,7 @@ Module AnIsoHCom
         If KdataChange > 0 Then
             tx = Fm & "ファイルが変更されていますが、保存なしでよいですか？"
             ix = MsgBox(tx, MsgBoxStyle.YesNo, "データ変更の警告")
-            If ix = 6 Then KdataChange = 0
+            If ix = MsgBoxResult.Yes Then KdataChange = 0
         End If
 
     End Sub

@@ -28,7 +28,7 @@ Public Class AnIsoHMenu
         ' As データファイル読み込み does, unsaved changes are confirmed first.
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         ' Fm is set to the chosen recent file and InOut to 0 before the load form is shown, so
         ' that form reads this file.
         Fm = UFileA(i)
@@ -92,9 +92,8 @@ Public Class AnIsoHMenu
         'データファイル読み込み
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        ' A return code of 7 from DataStoreCheck cancels this action; any other value lets it go
-        ' on.
-        If ReturnCode = 7 Then Exit Sub
+        ' A No from DataStoreCheck cancels this action; any other value lets it go on.
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
 
         InOut = 0
         Dim Dat As New AnIsoHDat6
@@ -161,7 +160,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '解析計算の実行
         KindBatch = 0
         Dim Calc As New AnIsoHCalc
@@ -172,7 +171,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '後処理（等高線図）の処理
         KindPost = 1
         Dim Post As New AnIsoHPost
@@ -183,7 +182,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '後処理（変位図）の処理
         KindPost = 2
         Dim Post As New AnIsoHPost
@@ -194,7 +193,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '後処理（解析結果の端数処理）の処理
         KindPost = 3
         Dim Post As New AnIsoHPost
@@ -205,7 +204,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '後処理（解析結果の主要値表示）の処理
         KindPost = 4
         Dim Post As New AnIsoHPost
@@ -218,7 +217,7 @@ Public Class AnIsoHMenu
         ' open forms.
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         End
     End Sub
 
@@ -270,7 +269,7 @@ Public Class AnIsoHMenu
 
         Dim ReturnCode As Integer
         Call DataStoreCheck(ReturnCode)
-        If ReturnCode = 7 Then Exit Sub
+        If ReturnCode = MsgBoxResult.No Then Exit Sub
         '解析計算のバッチ処理
         KindBatch = 1
         Dim Calb As New AnIsoHCalB

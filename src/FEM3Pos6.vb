@@ -1001,7 +1001,7 @@ Public Class FEM3Pos6
                         If kmouse > 0 Then
                             ' This is the eye elevation in degrees. For example, Eyeh = 2 x
                             ' Rlenmax and Rlenmodel = 3 x Rlenmax give about 33.7 degrees.
-                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / 3.141593F
+                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / Pai
                             ' The turn is set between a tilt of 90 - EyeAngle and its reverse, so
                             ' it is applied in the tilted frame and then the tilt is undone.
                             Call TmatrixCalE((90 - EyeAngle), 0, 0, TransMat)

@@ -1649,7 +1649,7 @@ Partial Public Class HSt3Draw
                             ' EyeAngle is the eye elevation in degrees. With Eyeh from HFactor 2
                             ' and DistFactor 3 it is atan(2/3) ≈ 33.7°. The dot turn is placed
                             ' between a tilt of 90 − EyeAngle and its reverse.
-                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / 3.141593F
+                            EyeAngle = Math.Atan(Eyeh / Rlenmodel) * 180 / Pai
                             Call TmatrixCalE(90 - EyeAngle, 0, 0, TransMat)
                             Call TmatrixCalD(0, 0, dot, cmat)
                             Call TmatMulti(TransMat, cmat)

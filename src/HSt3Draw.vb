@@ -1848,7 +1848,7 @@ Partial Public Class HSt3Draw
     ''' Does nothing until the first draw. Keeps the window at least 936 × 670, rebuilds the bitmap
     ''' at the new size and resets zoom and pan.
     ''' </summary>
-    Private Sub FEM3DDraw_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub HSt3Draw_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
         If InitFlag > 0 Then
             If Me.Width < 936 Then Me.Width = 936
             If Me.Height < 670 Then Me.Height = 670

@@ -785,7 +785,7 @@ Module AnIsoHCom
         For i = 1 To 3
             sum = sum + d(i) * d(i)
         Next
-        dval = CSng(Math.Sqrt(CDbl(sum)))
+        dval = Math.Sqrt(sum)
         For i = 1 To 3
             acos(i) = d(i) / dval
         Next
@@ -2231,7 +2231,7 @@ Module AnIsoHCom
                         distx = -xpos(1)
                         disty = -(Rlenmodel + ypos(1))
                         distz = -zpos(1)
-                        rr = CSng(Math.Sqrt(CDbl(distx * distx + disty * disty + distz * distz)))
+                        rr = Math.Sqrt(distx * distx + disty * disty + distz * distz)
                         nor0(1) = distx / rr
                         nor0(2) = disty / rr
                         nor0(3) = distz / rr
@@ -2242,7 +2242,7 @@ Module AnIsoHCom
                         disty = disty - (xpos(2) - xpos(1)) * (zpos(3) - zpos(1))
                         distz = (xpos(2) - xpos(1)) * (ypos(3) - ypos(1))
                         distz = distz - (ypos(2) - ypos(1)) * (xpos(3) - xpos(1))
-                        rr = CSng(Math.Sqrt(CDbl(distx * distx + disty * disty + distz * distz)))
+                        rr = Math.Sqrt(distx * distx + disty * disty + distz * distz)
                         pnor0(1) = distx / rr
                         pnor0(2) = disty / rr
                         pnor0(3) = distz / rr
@@ -3461,7 +3461,7 @@ Module AnIsoHCom
                     End If
                 End If
         End Select
-        dtot = CSng(Math.Sqrt(CDbl(rx * rx + ry * ry)))
+        dtot = Math.Sqrt(rx * rx + ry * ry)
         theta = tem * 3.0 * dtot / 50.0 '近似
 
     End Sub
@@ -3862,7 +3862,7 @@ Module AnIsoHCom
         yy = yy - (xbuf(2) - xbuf(1)) * (zbuf(3) - zbuf(1))
         zz = (xbuf(2) - xbuf(1)) * (ybuf(3) - ybuf(1))
         zz = zz - (ybuf(2) - ybuf(1)) * (xbuf(3) - xbuf(1))
-        dvec = CSng(Math.Sqrt(CDbl(xx * xx + yy * yy + zz * zz)))
+        dvec = Math.Sqrt(xx * xx + yy * yy + zz * zz)
         planevec(1) = xx / dvec
         planevec(2) = yy / dvec
         planevec(3) = zz / dvec
@@ -4042,8 +4042,8 @@ Module AnIsoHCom
             aaa(i, i) = 1.0
         Next i
 
-        cr = CSng(Math.Cos(CDbl(xx)))
-        sr = CSng(Math.Sin(CDbl(xx)))
+        cr = Math.Cos(xx)
+        sr = Math.Sin(xx)
         bbb(1, 1) = 1.0
         bbb(2, 2) = cr
         bbb(2, 3) = -sr
@@ -4051,8 +4051,8 @@ Module AnIsoHCom
         bbb(3, 3) = cr
         bbb(4, 4) = 1.0
 
-        cr = CSng(Math.Cos(CDbl(yy)))
-        sr = CSng(Math.Sin(CDbl(yy)))
+        cr = Math.Cos(yy)
+        sr = Math.Sin(yy)
         ccc(1, 1) = cr
         ccc(1, 3) = sr
         ccc(2, 2) = 1.0
@@ -4060,8 +4060,8 @@ Module AnIsoHCom
         ccc(3, 3) = cr
         ccc(4, 4) = 1.0
 
-        cr = CSng(Math.Cos(CDbl(zz)))
-        sr = CSng(Math.Sin(CDbl(zz)))
+        cr = Math.Cos(zz)
+        sr = Math.Sin(zz)
         ddd(1, 1) = cr
         ddd(1, 2) = -sr
         ddd(2, 1) = sr
@@ -4120,8 +4120,8 @@ Module AnIsoHCom
             aaa(i, i) = 1.0
         Next i
 
-        cr = CSng(Math.Cos(CDbl(xx)))
-        sr = CSng(Math.Sin(CDbl(xx)))
+        cr = Math.Cos(xx)
+        sr = Math.Sin(xx)
         bbb(1, 1) = 1.0
         bbb(2, 2) = cr
         bbb(2, 3) = sr
@@ -4129,8 +4129,8 @@ Module AnIsoHCom
         bbb(3, 3) = cr
         bbb(4, 4) = 1.0
 
-        cr = CSng(Math.Cos(CDbl(yy)))
-        sr = CSng(Math.Sin(CDbl(yy)))
+        cr = Math.Cos(yy)
+        sr = Math.Sin(yy)
         ccc(1, 1) = cr
         ccc(1, 3) = -sr
         ccc(2, 2) = 1.0
@@ -4138,8 +4138,8 @@ Module AnIsoHCom
         ccc(3, 3) = cr
         ccc(4, 4) = 1.0
 
-        cr = CSng(Math.Cos(CDbl(zz)))
-        sr = CSng(Math.Sin(CDbl(zz)))
+        cr = Math.Cos(zz)
+        sr = Math.Sin(zz)
         ddd(1, 1) = cr
         ddd(1, 2) = sr
         ddd(2, 1) = -sr

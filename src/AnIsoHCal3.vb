@@ -704,9 +704,7 @@ labelS:
     ''' </summary>
     Private Function EquaValue(ByVal cbuf() As Double, ByVal xb As Double) As Double
         '    3次方程式（直交管の主応力計算式）-----------------------
-        Dim ys As Double
-        ys = xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
-        EquaValue = ys
+        EquaValue = xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
     End Function
 
     ''' <summary>

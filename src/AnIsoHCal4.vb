@@ -590,9 +590,7 @@ Public Class AnIsoHCal4
         '三次方程式（x^3+cbuf(2)*x^2+cbuf(1)*x+cbuf(0)=0)
         '要素固有値の計算
         '---------------------------
-        Dim xd As Double
-        xd = (xb ^ 3) + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
-        EquaValue = xd
+        EquaValue = (xb ^ 3) + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
     End Function
     ''' <summary>
     ''' ElemFA finds the element holding the point and the Shape values used below; the load is
@@ -2323,7 +2321,7 @@ Public Class AnIsoHCal4
         '--------------------------
         '   経過時間の算出（秒）   -
         '--------------------------
-        Dim Rf2, Rf1, Pws As Single
+        Dim Rf2, Rf1 As Single
         If (date1.Date <> date2.Date) Then Rf1 = 24 * 3600
         Rf2 = 3600 * date1.Hour + 60 * date1.Minute + date1.Second
         Rf2 = Rf2 + 1.0E-03 * date1.Millisecond
@@ -2331,8 +2329,7 @@ Public Class AnIsoHCal4
         Rf1 = Rf1 + 3600 * date2.Hour + 60 * date2.Minute + date2.Second
         Rf1 = Rf1 + 1.0E-03 * date2.Millisecond
 
-        Pws = Rf1 - Rf2             '前回からの経過時間
-        Return Pws
+        Return Rf1 - Rf2             '前回からの経過時間
 
     End Function
     Private Sub AnIsoHCal4_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

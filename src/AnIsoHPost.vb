@@ -380,11 +380,11 @@ Public Class AnIsoHPost
 
         Select Case KindPost
             Case 1  '等高線図の作成
-                Dim C1 As New AnIsoHeatSt.HSt3Pos1()
+                Dim C1 As New HSt3Pos1()
                 C1.Show()
 
             Case 2 '変位図の作成
-                Dim C2 As New AnIsoHeatSt.FEM3Pos6()
+                Dim C2 As New FEM3Pos6()
                 C2.Show()
 
             Case 3  ' 解析結果の端数処理

@@ -1468,17 +1468,17 @@ Public Class AnIsoHCal4
         '--------------------------------
         '　結果ファイル書き込み2（追記）
         '-------------------------------
-        Dim Cr As String
+        Dim Stra As String
         Dim Ma, Mp As Integer
 
         If (NDmatrix > 1) Then
-            Cr = "ＦＥＭ行列分割数," & Str$(NDmatrix)
-            SwK.WriteLine(Cr)
+            Stra = "ＦＥＭ行列分割数," & Str$(NDmatrix)
+            SwK.WriteLine(Stra)
         End If
         SwK.WriteLine("-----------------------------------------------")
         SwK.WriteLine("＊＊＊ 計算結果（バンドマトリックス法） ＊＊＊")
-        Cr = "計算マトリックスの変数個数、ハーフバンド幅、保存インデックス数"
-        SwK.WriteLine(Cr)
+        Stra = "計算マトリックスの変数個数、ハーフバンド幅、保存インデックス数"
+        SwK.WriteLine(Stra)
         If (NDmatrix = 1) Then
             Ma = Neff
         Else
@@ -1487,15 +1487,15 @@ Public Class AnIsoHCal4
         ' Counts band entries including index 0. Example: Neff 1000 and mb 100 give 1001 × 101 =
         ' 101101.
         Mp = (Ma + 1) * (mb + 1)
-        Cr = "   " & Str$(Neff) & ",   " & Str$(mb) & ",   " & Str$(Mp)
-        SwK.WriteLine(Cr)
+        Stra = "   " & Str$(Neff) & ",   " & Str$(mb) & ",   " & Str$(Mp)
+        SwK.WriteLine(Stra)
         SwK.WriteLine("-----------------------------------------------")
     End Sub
     Private Sub ResFile3()
         '-------------------------
         '　結果ファイル書き込み3
         '-------------------------
-        Dim Cr As String
+        Dim Stra As String
         Dim I, J, k As Integer
         Dim r(3) As Single
 
@@ -1512,70 +1512,70 @@ Public Class AnIsoHCal4
                     KDispMax(k) = I
                 End If
             Next
-            Cr = Str$(I) & ",  " & Str$(r(1)) & ",  " & Str$(r(2))
-            Cr = Cr & ",  " & Str$(r(3))
-            SwK.WriteLine(Cr)
+            Stra = Str$(I) & ",  " & Str$(r(1)) & ",  " & Str$(r(2))
+            Stra = Stra & ",  " & Str$(r(3))
+            SwK.WriteLine(Stra)
         Next
     End Sub
     Private Sub ResFile4()
         '-------------------------
         '　結果ファイル書き込み4
         '-------------------------
-        Dim Cr, Cr2 As String
+        Dim Stra, Strb As String
         Dim k As Integer
 
-        Cr2 = "-------------------------------------------------------"
-        Cr = "注）σmax、σminは正負込みの最大、最小。その他は絶対値の最大。"
-        SwK.WriteLine(Cr2)
+        Strb = "-------------------------------------------------------"
+        Stra = "注）σmax、σminは正負込みの最大、最小。その他は絶対値の最大。"
+        SwK.WriteLine(Strb)
         SwK.WriteLine("＜最大値データ＞")
-        SwK.WriteLine(Cr)
-        CalcRes = "＜最大値データ＞" & AnIsoHCom.Cr & Cr
-        Cr = "変数項目、  最大値、        節点番号"
-        SwK.WriteLine(Cr)
-        CalcRes = CalcRes & AnIsoHCom.Cr & Cr
+        SwK.WriteLine(Stra)
+        CalcRes = "＜最大値データ＞" & Cr & Stra
+        Stra = "変数項目、  最大値、        節点番号"
+        SwK.WriteLine(Stra)
+        CalcRes = CalcRes & Cr & Stra
         For k = 1 To 3
             Select Case k
                 Case 1
-                    Cr = "δX"
+                    Stra = "δX"
                 Case 2
-                    Cr = "δY"
+                    Stra = "δY"
                 Case 3
-                    Cr = "δZ"
+                    Stra = "δZ"
             End Select
-            Cr = Cr & ",  "
+            Stra = Stra & ",  "
             ' Pads the label to 10 characters and the value to column 30.
-            Cr = Cr & Space(10 - Len(Cr)) & Str$(DispMax(k)) & ",  "
-            Cr = Cr & Space(30 - Len(Cr)) & Str$(KDispMax(k))
-            SwK.WriteLine(Cr)
+            Stra = Stra & Space(10 - Len(Stra)) & Str$(DispMax(k)) & ",  "
+            Stra = Stra & Space(30 - Len(Stra)) & Str$(KDispMax(k))
+            SwK.WriteLine(Stra)
         Next
         For k = 1 To 10
             Select Case k
                 Case 1
-                    Cr = "σx"
+                    Stra = "σx"
                 Case 2
-                    Cr = "σy"
+                    Stra = "σy"
                 Case 3
-                    Cr = "σz"
+                    Stra = "σz"
                 Case 4
-                    Cr = "τxy"
+                    Stra = "τxy"
                 Case 5
-                    Cr = "τyz"
+                    Stra = "τyz"
                 Case 6
-                    Cr = "τzx"
+                    Stra = "τzx"
                 Case 7
-                    Cr = "σmax"
+                    Stra = "σmax"
                 Case 8
-                    Cr = "σmin"
+                    Stra = "σmin"
                 Case 9
-                    Cr = "τmax"
+                    Stra = "τmax"
                 Case 10
-                    Cr = "σmises"
+                    Stra = "σmises"
             End Select
-            Cr = Cr & ",  "
-            Cr = Cr & Space(10 - Len(Cr)) & Str$(StMax(k)) & ",  "
-            Cr = Cr & Space(30 - Len(Cr)) & Str$(KStMax(k))
-            SwK.WriteLine(Cr)
-            CalcRes = CalcRes & AnIsoHCom.Cr & Cr
+            Stra = Stra & ",  "
+            Stra = Stra & Space(10 - Len(Stra)) & Str$(StMax(k)) & ",  "
+            Stra = Stra & Space(30 - Len(Stra)) & Str$(KStMax(k))
+            SwK.WriteLine(Stra)
+            CalcRes = CalcRes & Cr & Stra
         Next
 
     End Sub
